@@ -1,0 +1,419 @@
+Imports DocumentFormat.OpenXml
+Imports Zalrovan.Mos.Mos2019.Core
+Imports System.Windows.Forms
+Imports DocumentFormat.OpenXml.Drawing.Charts
+Imports DocumentFormat.OpenXml.Drawing.Spreadsheet
+
+''' <summary>
+''' Checks the pie-of-pie chart on the sheet against the model answer: chart count, anchor
+''' cells, legend, chart type settings, data labels, series values, data points and categories.
+''' The chart titled 商品別売上数 is present in both workbooks and is left out.
+''' </summary>
+Public Class Verifier1_4_5
+    Inherits AbstractSpreadsheetVerifier
+
+    Private Const TargetSheetName As String = "売上数集計"
+
+    ''' <summary>
+    ''' These identify the chart that is left out, by drawing name, title and drawing id.
+    ''' </summary>
+    Private Const NontargetGraph As String = "グラフ 1"
+    Private Const NontargetGraphName As String = "商品別売上数"
+    Private Const NonTargetGraphId As String = "2"
+
+    Protected Overrides Function VerifyInner() As Boolean
+
+        Dim workSheetIndex As Integer
+        Dim answerSheetIndex As Integer
+        Dim workChart As IEnumerable(Of Chart)
+        Dim answerChart As IEnumerable(Of Chart)
+
+        '目的のシートを取得する
+        workSheetIndex = WorkDocument.GetSheetIndex(TargetSheetName)
+        answerSheetIndex = AnswerDocument.GetSheetIndex(TargetSheetName)
+
+        workChart = WorkDocument.GetCharts(workSheetIndex)
+        answerChart = AnswerDocument.GetCharts(answerSheetIndex)
+
+        '個数が異なっていればfalse
+        If Not workChart.Count.ToString.Equals(answerChart.Count.ToString) Then
+            Return False
+        End If
+
+        'グラフ内の特定グラフ以外のグラフを取り出す
+        Dim workTargetChart As New Chart
+        ' The last chart whose title differs from the excluded title becomes the target.
+        For Each work In workChart
+            If work.Title.InnerText = NontargetGraphName Then
+            Else
+                If workTargetChart Is Nothing Then
+                    Return False
+                Else
+                    workTargetChart = work
+                End If
+            End If
+        Next
+
+
+        Dim answerTargetChart As New Chart
+        For Each answer In answerChart
+            If answer.Title.InnerText = NontargetGraphName Then
+            Else
+                If answerTargetChart Is Nothing Then
+                    Return False
+                Else
+                    answerTargetChart = answer
+                End If
+            End If
+        Next
+
+        'セルの位置が存在しなければfalse
+        If Not IsSameToCellAncor(workSheetIndex, answerSheetIndex) Then
+            Return False
+        End If
+
+        'グラフの設定が不一致であればfalse
+        If Not IsSameChart(workTargetChart, answerTargetChart) Then
+            Return False
+        End If
+
+
+        '正解とする
+        Return True
+
+    End Function
+
+
+    ''' <summary>
+    ''' Legend first, then plot area; the first mismatch ends the check.
+    ''' </summary>
+    Private Function IsSameChart(workChart As Chart, answerChart As Chart) As Boolean
+        '凡例が異なっていればfalse
+        If Not IsSameLegend(workChart, answerChart) Then
+            Return False
+        End If
+
+        If Not IsSamePlotArea(workChart, answerChart) Then
+            Return False
+        End If
+
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' No legend on either side counts as a match, and a legend on one side only fails.
+    ''' Position is compared only when the answer sets one.
+    ''' </summary>
+    Private Function IsSameLegend(workChart As Chart, answerChart As Chart) As Boolean
+
+        Dim workLengend As Legend = workChart.Legend
+        Dim answerLengend As Legend = answerChart.Legend
+
+        '共に凡例がない場合はtrueとする
+        If workLengend Is Nothing AndAlso answerLengend Is Nothing Then
+            Return True
+        End If
+        '片方にのみ存在する場合はFalse
+        If IsExistEither(workLengend, answerLengend) Then
+            Return False
+        End If
+
+        '片方にのみ位置設定が存在する場合はFalse
+        If IsExistEither(answerLengend.LegendPosition, workLengend.LegendPosition) Then
+            Return False
+        End If
+
+
+        ' When neither legend sets a position, both count as equal.
+        If answerLengend.LegendPosition Is Nothing = False Then
+            '位置の設定が異なっていればFalse
+            If Not IsSameVal_OpenXmlSimpleType(workLengend.LegendPosition.Val, answerLengend.LegendPosition.Val, Nothing) Then
+                Return False
+            End If
+        End If
+
+
+        Return True
+
+    End Function
+
+    ''' <summary>
+    ''' Both plot areas must hold an of-pie chart; any other chart type fails. VaryColors,
+    ''' OfPieType and the second pie size are compared before data labels and the first series.
+    ''' </summary>
+    Private Function IsSamePlotArea(workChart As Chart, answerChart As Chart) As Boolean
+        Dim workPlotArea As PlotArea = workChart.PlotArea
+        Dim answerPlotArea As PlotArea = answerChart.PlotArea
+
+        If workPlotArea Is Nothing OrElse answerPlotArea Is Nothing Then
+            Return False
+        End If
+
+        Dim workOfPieChart As OfPieChart = workPlotArea.Elements(Of OfPieChart)().FirstOrDefault()
+        Dim answerOfPieChart As OfPieChart = answerPlotArea.Elements(Of OfPieChart)().FirstOrDefault()
+
+        If workOfPieChart Is Nothing OrElse answerOfPieChart Is Nothing Then
+            Return False
+        End If
+
+        ' These are the chart-level labels directly under the of-pie element, not labels set
+        ' on a series.
+        Dim workDataLables As DataLabels = workOfPieChart.Elements(Of DataLabels)().FirstOrDefault()
+        Dim answerDataLables As DataLabels = answerOfPieChart.Elements(Of DataLabels)().FirstOrDefault()
+
+        Dim workGapWidth As GapWidth = workOfPieChart.Elements(Of GapWidth)().FirstOrDefault()
+        Dim answerGapWidth As GapWidth = answerOfPieChart.Elements(Of GapWidth)().FirstOrDefault()
+
+
+        Dim workSecondSize = workOfPieChart.Elements(Of SecondPieSize)().FirstOrDefault()
+        Dim answerSecondSize = answerOfPieChart.Elements(Of SecondPieSize)().FirstOrDefault()
+        If Not IsSameVal_OpenXmlSimpleType(workOfPieChart.VaryColors.Val, answerOfPieChart.VaryColors.Val, Nothing) Then
+            Return False
+        End If
+
+        ' OfPieType tells pie-of-pie from bar-of-pie, so the learner's chart must use the same
+        ' variant.
+        If Not IsSameVal_OpenXmlSimpleType(workOfPieChart.OfPieType.Val, answerOfPieChart.OfPieType.Val, Nothing) Then
+            Return False
+        End If
+
+        ' Sizes must be exactly equal; for example, 75 in the answer and 100 in the learner
+        ' file fail.
+        If Not workSecondSize.Val.Value = answerSecondSize.Val.Value Then
+            Return False
+        End If
+
+        If Not IsSameDataLables(workDataLables, answerDataLables) Then
+            Return False
+        End If
+
+        ' Only the first series of each chart is compared.
+        Dim workPieChartSeriese = workOfPieChart.Elements(Of PieChartSeries)().FirstOrDefault()
+        Dim answerPieChartSeriese = answerOfPieChart.Elements(Of PieChartSeries)().FirstOrDefault()
+
+        If Not IsSameValues(workPieChartSeriese, answerPieChartSeriese) Then
+            Return False
+        End If
+
+        If Not IsSameDataPoints(workPieChartSeriese, answerPieChartSeriese) Then
+            Return False
+        End If
+
+        If Not IsSameCategoryAxisData(workPieChartSeriese, answerPieChartSeriese) Then
+            Return False
+        End If
+
+
+        Return True
+
+    End Function
+
+    ''' <summary>
+    ''' No labels on either side match, and labels on one side only fail. Each of the seven show
+    ''' flags is then compared through IsSameBooleanTypeVal.
+    ''' </summary>
+    Private Function IsSameDataLables(work As DataLabels, answer As DataLabels) As Boolean
+        If work Is Nothing AndAlso answer Is Nothing Then
+            Return True
+        End If
+
+        If IsExistEither(work, answer) Then
+            Return False
+        End If
+
+        If Not IsSameBooleanTypeVal(Of ShowLegendKey)(work.GetFirstChild(Of ShowLegendKey), answer.GetFirstChild(Of ShowLegendKey)) Then
+            Return False
+        End If
+
+        If Not IsSameBooleanTypeVal(Of ShowValue)(work.GetFirstChild(Of ShowValue), answer.GetFirstChild(Of ShowValue)) Then
+            Return False
+        End If
+
+        If Not IsSameBooleanTypeVal(Of ShowCategoryName)(work.GetFirstChild(Of ShowCategoryName), answer.GetFirstChild(Of ShowCategoryName)) Then
+            Return False
+        End If
+
+        If Not IsSameBooleanTypeVal(Of ShowSeriesName)(work.GetFirstChild(Of ShowSeriesName), answer.GetFirstChild(Of ShowSeriesName)) Then
+            Return False
+        End If
+
+        If Not IsSameBooleanTypeVal(Of ShowPercent)(work.GetFirstChild(Of ShowPercent), answer.GetFirstChild(Of ShowPercent)) Then
+            Return False
+        End If
+
+        If Not IsSameBooleanTypeVal(Of ShowBubbleSize)(work.GetFirstChild(Of ShowBubbleSize), answer.GetFirstChild(Of ShowBubbleSize)) Then
+            Return False
+        End If
+
+        If Not IsSameBooleanTypeVal(Of ShowLeaderLines)(work.GetFirstChild(Of ShowLeaderLines), answer.GetFirstChild(Of ShowLeaderLines)) Then
+            Return False
+        End If
+
+        Return True
+
+    End Function
+
+
+    ''' <summary>
+    ''' Values match by the reference formula text, not by cached numbers, so "$B$4:$B$10" and
+    ''' "B4:B10" count as different.
+    ''' </summary>
+    Private Function IsSameValues(work As PieChartSeries, answer As PieChartSeries) As Boolean
+
+        Dim workValues As Values = work.Elements(Of Values)().FirstOrDefault()
+        Dim answerValues As Values = answer.Elements(Of Values)().FirstOrDefault()
+
+        Dim workFormura = workValues.NumberReference.Formula.InnerText
+        Dim answerFormura = answerValues.NumberReference.Formula.InnerText
+        If Not workFormura.Equals(answerFormura) Then
+            Return False
+        End If
+
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Data points are paired by their order in the series, and their counts must be equal.
+    ''' Bubble3D is compared only when the answer sets it.
+    ''' </summary>
+    Private Function IsSameDataPoints(work As PieChartSeries, answer As PieChartSeries) As Boolean
+
+        Dim workDataPoints As IEnumerable(Of DataPoint) = work.Elements(Of DataPoint)()
+        Dim answerDataPoints As IEnumerable(Of DataPoint) = answer.Elements(Of DataPoint)()
+
+        '要素数が異なっていればFalse
+        If Not workDataPoints.Count = answerDataPoints.Count Then
+            Return False
+        End If
+
+        '要素数の分ループし比較（目視）
+        For i As Integer = 0 To workDataPoints.Count - 1
+
+            Dim workDataPoint As DataPoint = workDataPoints.ElementAt(i)
+            Dim answerDataPoint As DataPoint = answerDataPoints.ElementAt(i)
+
+            '解答データに「Bubble3D」がある場合は比較する
+            If answerDataPoint.Bubble3D Is Nothing = False Then
+                '解答データにしかない場合はFalse
+                If workDataPoint.Bubble3D Is Nothing Then
+                    Return False
+                End If
+
+                If Not IsSameVal_OpenXmlSimpleType(workDataPoint.Bubble3D.Val, answerDataPoint.Bubble3D.Val, Nothing) Then
+                    Return False
+                End If
+            End If
+
+            ' 解答データに「ChartShapeProperties」がある場合は確認する
+            If answerDataPoint.ChartShapeProperties Is Nothing = False Then
+                '解答データにしかない場合はFalse
+                If workDataPoint.ChartShapeProperties Is Nothing Then
+                    Return False
+                End If
+
+            End If
+
+        Next
+        Return True
+
+    End Function
+
+    ''' <summary>
+    ''' The category formula text must match exactly. Then the cached point count must match,
+    ''' and then each cached point's text in order.
+    ''' </summary>
+    Private Function IsSameCategoryAxisData(work As PieChartSeries, answer As PieChartSeries) As Boolean
+
+        Dim workCategoryAxisData As CategoryAxisData = work.Elements(Of CategoryAxisData)().FirstOrDefault()
+        Dim answerCategoryAxisData As CategoryAxisData = answer.Elements(Of CategoryAxisData)().FirstOrDefault()
+
+        Dim workStringReference As StringReference = workCategoryAxisData.StringReference
+        Dim answerStringReference As StringReference = answerCategoryAxisData.StringReference
+
+        Dim workFormualeu = workStringReference.Formula.InnerText
+        Dim answerFormula = answerStringReference.Formula.InnerText
+
+        If Not workFormualeu.Equals(answerFormula) Then
+            Return False
+        End If
+
+        ' PointCount is the number of cached categories; for example, 6 against 5 fails before
+        ' the per-point loop.
+        Dim workCasheCount = workStringReference.StringCache.PointCount.Val
+        Dim answerCasheCount = answerStringReference.StringCache.PointCount.Val
+
+        If Not workCasheCount.Value = answerCasheCount.Value Then
+            Return False
+        End If
+
+        'StringPointの取得
+        Dim workStringPoint = workStringReference.StringCache.Elements(Of StringPoint).ToList()
+        Dim answerStringPoint = answerStringReference.StringCache.Elements(Of StringPoint).ToList()
+
+        ' Points are compared by position, so reordered categories fail.
+        For i As Integer = 0 To workStringPoint.Count - 1
+
+            Dim workString = workStringPoint(i)
+            Dim answerString = answerStringPoint(i)
+
+            If Not workString.NumericValue.InnerText.Equals(answerString.NumericValue.InnerText) Then
+                Return False
+            End If
+
+        Next
+
+        Return True
+
+    End Function
+
+
+
+    ''' <summary>
+    ''' Both sheets must have the same number of two-cell anchors. Then the learner's
+    ''' non-excluded chart must span rows 2 to 13, columns H to M.
+    ''' </summary>
+    Private Function IsSameToCellAncor(workSheetIndex As Integer, answerSheetIndex As Integer) As Boolean
+        Dim workCellAncorss As IEnumerable(Of TwoCellAnchor) = WorkDocument.GetTwoCellAncor(workSheetIndex, False)
+        Dim answerCellAncorss As IEnumerable(Of TwoCellAnchor) = AnswerDocument.GetTwoCellAncor(answerSheetIndex, False)
+
+        '要素数が異なっていればFalse
+        If Not workCellAncorss.Count.ToString.Equals(answerCellAncorss.Count.ToString) Then
+            Return False
+        End If
+
+        '比較対象のTwoCellAncorを入れるための変数
+        Dim workTargetCellAncor = New TwoCellAnchor
+
+        '要素数の分ループし比較（目視）
+        For Each work In workCellAncorss
+
+            Dim workGraphic As GraphicFrame = work.Elements(Of GraphicFrame)().FirstOrDefault()
+            Dim workProfies = workGraphic.NonVisualGraphicFrameProperties.NonVisualDrawingProperties
+            '非共通の名前を持つグラフか、Idで比較
+
+            If Not workProfies.Name.Value.Equals(NontargetGraph) Then
+                If workProfies.Id.Value.Equals(NonTargetGraphId) Then
+                    Return False
+                Else
+                    ' The last anchor that is not excluded becomes the target.
+                    workTargetCellAncor = work
+                End If
+            End If
+
+        Next
+
+        '比較対象要素がない場合false
+        If workTargetCellAncor Is Nothing Then
+            Return False
+        End If
+
+        '表示位置とサイズの不一致であればfalse
+        If Not IsSameCellAddress(workTargetCellAncor, 2, "H", 13, "M") Then
+            Return False
+        End If
+
+        Return True
+
+    End Function
+
+End Class

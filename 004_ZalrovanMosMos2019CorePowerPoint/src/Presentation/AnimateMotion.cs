@@ -1,0 +1,93 @@
+using C = DocumentFormat.OpenXml.Drawing;
+using D = DocumentFormat.OpenXml.Drawing.Diagrams;
+using Dgm14 = DocumentFormat.OpenXml.Office2010.Drawing.Diagram;
+using Ovml = DocumentFormat.OpenXml.Vml.Office;
+using O = DocumentFormat.OpenXml.Office;
+using Oetg = DocumentFormat.OpenXml.Office.CustomUI;
+using A14 = DocumentFormat.OpenXml.Office2010.Drawing;
+using Ap = DocumentFormat.OpenXml.Office2010.ExtendedProperties;
+using P10 = DocumentFormat.OpenXml.Office2010.PowerPoint;
+using A16 = DocumentFormat.OpenXml.Office2016.Drawing;
+using A15 = DocumentFormat.OpenXml.Office2013.Drawing;
+using P = DocumentFormat.OpenXml.Presentation;
+using P14 = DocumentFormat.OpenXml.Office2010.PowerPoint;
+using P15 = DocumentFormat.OpenXml.Office2013.PowerPoint;
+using P159 = DocumentFormat.OpenXml.Office2013.PowerPoint.Roaming;
+using P188 = DocumentFormat.OpenXml.Office2018.PowerPoint;
+using P228 = DocumentFormat.OpenXml.Office2019.PowerPoint.Theming;
+using P14116 = DocumentFormat.OpenXml.Office2014.PowerPoint.TransitionFlash;
+using V = DocumentFormat.OpenXml.Vml;
+using Vt = DocumentFormat.OpenXml.VariantTypes;
+using Data =DocumentFormat.OpenXml.CustomXmlDataProperties;
+using O_new = DocumentFormat.OpenXml.Office2013.Word;
+namespace Zalrovan.Mos.Mos2019.Core.PowerPoint2016Wrapper.Presentation
+{
+	/// <summary>
+	/// Read-only snapshot of a motion-path animation element. Attribute values are copied once at
+	/// construction, so later edits to the source element are not reflected, except through
+	/// CommonBehavior, which reads the source on each call.
+	/// </summary>
+	public class AnimateMotion : Wrapper<P.AnimateMotion>
+	{
+		private CommonBehavior _commonBehavior;
+		private DocumentFormat.OpenXml.Presentation.AnimateMotionBehaviorOriginValues _origin;
+		private string _path;
+		private DocumentFormat.OpenXml.Presentation.AnimateMotionPathEditModeValues _pathEditMode;
+		private string _pointTypes;
+		public AnimateMotion(PresentationDocument document, P.AnimateMotion source) : base(document, source)
+		{
+			// An absent attribute leaves the field at its default: null for the strings, the
+			// enum's default value for Origin and PathEditMode, so callers cannot tell "absent"
+			// from that default.
+			if(source.Origin!=null)
+				_origin= source.Origin.Value;
+		if(source.Path!=null)
+				_path= source.Path.Value;
+		if(source.PathEditMode!=null)
+				_pathEditMode= source.PathEditMode.Value;
+		if(source.PointTypes!=null)
+				_pointTypes= source.PointTypes.Value;
+		}
+		public CommonBehavior CommonBehavior
+		{
+			get
+			{
+				// Returns null whenever the source has no common behavior, even if a wrapper was
+				// built earlier; otherwise the wrapper is created on first access and reused.
+				if(Source.CommonBehavior == null)
+				return null;
+				else if(_commonBehavior ==null)
+				_commonBehavior = new CommonBehavior(Document, Source.CommonBehavior);
+				return _commonBehavior;
+			}
+		}
+		public P.AnimateMotionBehaviorOriginValues Origin
+		{
+			get
+			{
+				return _origin;
+			}
+		}
+		public string Path
+		{
+			get
+			{
+				return _path;
+			}
+		}
+		public P.AnimateMotionPathEditModeValues PathEditMode
+		{
+			get
+			{
+				return _pathEditMode;
+			}
+		}
+		public string PointTypes
+		{
+			get
+			{
+				return _pointTypes;
+			}
+		}
+	}
+}
