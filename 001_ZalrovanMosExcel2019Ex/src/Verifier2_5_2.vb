@@ -49,13 +49,13 @@ Public Class Verifier2_5_2
     ''' 小学生ビギナーマクロが実行されているか、オートフィルターが設定されているか
     ''' </summary>
     Protected Overrides Function VerifyInner() As Boolean
-        ' In setup mode the macro names come from WorkOfficeManager.LastStatus. Otherwise they
+        ' In practice mode the macro names come from WorkOfficeManager.LastStatus. Otherwise they
         ' come from the current test's status for this task's project row.
         Dim realTestContent As RealTestContent
         Dim excelStatus As Excel16Manager.Excel15Status
 
         'バージョン整備に伴い、ProjectRowで状態を取得するように変更
-        If Me.Mode = TestMode.SetupMode Then
+        If Me.Mode = TestMode.Practice Then
 
             'マクロが含まれているか
             If WorkOfficeManager.LastStatus.WorkBookMacroNames.Contains(TargetMacroName) = False Then

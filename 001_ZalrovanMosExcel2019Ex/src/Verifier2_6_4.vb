@@ -11,7 +11,7 @@ Public Class Verifier2_6_4
     Protected Overrides Function VerifyInner() As Boolean
         ' コントロール パネル([ファイル]タブ→[その他]→[オプション]→[トラスト センター]→[トラスト センターの設定]→[マクロの設定])にて「すべてのマクロを有効にする」にチェックがついていたとき
         ' 「このフォルダー以下にあるトラストされているドキュメントを信頼する」
-        Dim reg As RegistoryInfo(Of Integer) = Excel2019Registry(Of Integer).VBAWarnings.GetRegistoryInfo()
+        Dim reg As RegistoryInfo(Of Integer) = ExcelRegistry(Of Integer).VBAWarnings.GetRegistoryInfo()
         ' A missing VBAWarnings value fails instead of falling back to a default.
         If reg.HasKey = False Then
             Return False

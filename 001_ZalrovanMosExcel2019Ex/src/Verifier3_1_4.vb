@@ -20,7 +20,7 @@ Public Class Verifier3_1_4
         ' Cell A11 is expected to hold a shared-string index. Integer.Parse throws if the cell
         ' is empty or its text is not numeric.
         Dim workCell As Cell = Me.WorkDocument.GetCell(workSheetIndex, rowY, columnX)
-        Dim answerCell As Cell = Me.AnswerDocument.GetCell(workSheetIndex, rowY, columnX)
+        Dim answerCell As Cell = Me.AnswerDocument.GetCell(answerSheetIndex, rowY, columnX)
 
         ' The plain text is compared first. Then the XML of the last child of each
         ' shared-string item is compared, so a run with different formatting fails even when

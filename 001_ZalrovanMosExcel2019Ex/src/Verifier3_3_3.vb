@@ -19,7 +19,7 @@ Public Class Verifier3_3_3
         ' The protection element is read from both workbooks. The task fails if IsExistEither
         ' returns True. Otherwise the protected cell ranges on 料金表 must also match.
         Dim workSP As SheetProtection = Me.WorkDocument.GetSheetProtection(workSheetIndex)
-        Dim answerSP As SheetProtection = Me.AnswerDocument.GetSheetProtection(workSheetIndex)
+        Dim answerSP As SheetProtection = Me.AnswerDocument.GetSheetProtection(answerSheetIndex)
 
         '存在チェック
         If IsExistEither(workSP, answerSP) Then Return False

@@ -19,7 +19,7 @@ Public Class Verifier3_4_1
         ' The conditional formatting on A6:I80 must match, and the macro 割引対象 must also exist.
         ' In partial mode the macro names come from the work Office manager's last status.
         ' Otherwise they come from the status saved for this task's project.
-        If Me.Mode = Mos2019.Core.TestMode.[Partial] Then
+        If Me.Mode = Mos2019.Core.TestMode.Practice Then
             ' 操作コンテンツ
             If Not Me.WorkOfficeManager.LastStatus.WorkBookMacroNames.Contains(TargetMacroName) Then Return False
         Else

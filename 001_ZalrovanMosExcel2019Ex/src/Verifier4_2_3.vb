@@ -10,9 +10,9 @@ Public Class Verifier4_2_3
     ''' 解答として数値を表示
     ''' </summary>
     Protected Overrides Function VerifyInner() As Boolean
-        LogUtility.WriteEntry(System.Reflection.MethodBase.GetCurrentMethod, "HasKey：" & Excel2019Registry(Of Integer).NumberAsText.Key, TraceEventType.Information)
-        LogUtility.WriteEntry(System.Reflection.MethodBase.GetCurrentMethod, "hasName：" & Excel2019Registry(Of Integer).NumberAsText.Name, TraceEventType.Information)
-        Dim reg As RegistoryInfo(Of Integer) = Excel2019Registry(Of Integer).NumberAsText.GetRegistoryInfo
+        LogUtility.WriteEntry(System.Reflection.MethodBase.GetCurrentMethod, "HasKey：" & ExcelRegistry(Of Integer).NumberAsText.Key, TraceEventType.Information)
+        LogUtility.WriteEntry(System.Reflection.MethodBase.GetCurrentMethod, "hasName：" & ExcelRegistry(Of Integer).NumberAsText.Name, TraceEventType.Information)
+        Dim reg As RegistoryInfo(Of Integer) = ExcelRegistry(Of Integer).NumberAsText.GetRegistoryInfo
         LogUtility.WriteEntry(System.Reflection.MethodBase.GetCurrentMethod, "HasKey：" & reg.HasKey, TraceEventType.Information)
         LogUtility.WriteEntry(System.Reflection.MethodBase.GetCurrentMethod, "hasName：" & reg.HasName, TraceEventType.Information)
         LogUtility.WriteEntry(System.Reflection.MethodBase.GetCurrentMethod, "Value：" & reg.Value, TraceEventType.Information)

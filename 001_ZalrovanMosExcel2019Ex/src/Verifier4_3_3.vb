@@ -59,8 +59,8 @@ Public Class Verifier4_3_3
     Private Function IsSameNonVisualPicturePropertiesExtension(workTwoCellAnchor As TwoCellAnchor, answerTwoCellAnchor As TwoCellAnchor) As Boolean
 
         ' get picture.
-        Dim workPicture As Picture = workTwoCellAnchor.Elements(Of Picture).FirstOrDefault
-        Dim answerPicture As Picture = answerTwoCellAnchor.Elements(Of Picture).FirstOrDefault
+        Dim workPicture As DocumentFormat.OpenXml.Drawing.Spreadsheet.Picture = workTwoCellAnchor.Elements(Of DocumentFormat.OpenXml.Drawing.Spreadsheet.Picture).FirstOrDefault
+        Dim answerPicture As DocumentFormat.OpenXml.Drawing.Spreadsheet.Picture = answerTwoCellAnchor.Elements(Of DocumentFormat.OpenXml.Drawing.Spreadsheet.Picture).FirstOrDefault
 
         If (workPicture Is Nothing) Then
             Return False

@@ -5,7 +5,7 @@ Public Class Verifier4_6_4
 
     Protected Overloads Overrides Function VerifyInner() As Boolean
         ' Passes only when the VBAWarnings registry key exists and its value is 2.
-        Dim vbaWarnigs As RegistoryInfo(Of Int32) = Excel2019Registry(Of Int32).VBAWarnings.GetRegistoryInfo()
+        Dim vbaWarnigs As RegistoryInfo(Of Int32) = ExcelRegistry(Of Int32).VBAWarnings.GetRegistoryInfo()
         If Not vbaWarnigs.HasKey Then
             Return False
         End If

@@ -55,7 +55,7 @@ Public Class Verifier5_2_1
             Dim ColumnNumber As Integer = SpreadsheetDocument.GetColumnNumberFromLetter("B")
             isSame = IsSameCellStyle(workSheetIndex, currentRow, ColumnNumber, answerSheetIndex, ExpectedNumberFormats, False)
             If isSame = False Then Return False
-            isSame = IsSameFormulaA1(workSheetIndex, currentRow, "B", answerSheetIndex, ExpectedFormulaBaseList)
+            isSame = IsSameFormulaA1(workSheetIndex, currentRow, "B", answerSheetIndex, Nothing)
             If isSame = False Then Return False
         Next
         'C4 セルの数式を確認する

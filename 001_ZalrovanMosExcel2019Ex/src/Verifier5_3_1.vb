@@ -16,7 +16,7 @@ Public Class Verifier5_3_1
 
         '解答のシートインデックスを取得する
         Dim answerSheetIndex As Integer = AnswerDocument.GetSheetIndex(SheetName)
-        Dim answerSheetFormatProperties As DocumentFormat.OpenXml.Spreadsheet.SheetFormatProperties = AnswerDocument.GetWorkSheet(workSheetIndex).Elements(Of DocumentFormat.OpenXml.Spreadsheet.SheetFormatProperties)().FirstOrDefault()
+        Dim answerSheetFormatProperties As DocumentFormat.OpenXml.Spreadsheet.SheetFormatProperties = AnswerDocument.GetWorkSheet(answerSheetIndex).Elements(Of DocumentFormat.OpenXml.Spreadsheet.SheetFormatProperties)().FirstOrDefault()
         '行のグループ化を行っているか確認する
         If workSheetFormatProperties Is Nothing OrElse workSheetFormatProperties.OutlineLevelRow Is Nothing Then Return False
         Dim isSame As Boolean = answerSheetFormatProperties.OutlineLevelRow.Value.Equals(workSheetFormatProperties.OutlineLevelRow.Value)
@@ -26,7 +26,7 @@ Public Class Verifier5_3_1
         '作業者のシートと模範解答のシートにColumnsがあり列のグループ化を行っていない場合は
         '一致していない
         Dim workColumns As DocumentFormat.OpenXml.Spreadsheet.Columns = WorkDocument.GetWorkSheet(workSheetIndex).Elements(Of DocumentFormat.OpenXml.Spreadsheet.Columns)().FirstOrDefault()
-        Dim answerColumns As DocumentFormat.OpenXml.Spreadsheet.Columns = AnswerDocument.GetWorkSheet(workSheetIndex).Elements(Of DocumentFormat.OpenXml.Spreadsheet.Columns)().FirstOrDefault()
+        Dim answerColumns As DocumentFormat.OpenXml.Spreadsheet.Columns = AnswerDocument.GetWorkSheet(answerSheetIndex).Elements(Of DocumentFormat.OpenXml.Spreadsheet.Columns)().FirstOrDefault()
         '双方の数が一致するか確認する
         Dim workColumnsEnumerable As IEnumerable(Of DocumentFormat.OpenXml.Spreadsheet.Column) = workColumns.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Column)()
         Dim answerColumnsEnumerable As IEnumerable(Of DocumentFormat.OpenXml.Spreadsheet.Column) = answerColumns.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Column)()

@@ -18,7 +18,7 @@ Public Class Verifier5_6_3 : Inherits AbstractSpreadsheetVerifier
 
         For rowindex = 5 To 19
             '数式が存在すること
-            If Not IsSameFormulaA1(workSheetIndex, rowindex, Columnindex, Nothing, AbstractSpreadsheetVerifier.SheetIndexType.WORK_SHEET_INDEX) Then
+            If Not IsSameFormulaA1(workSheetIndex, rowindex, Columnindex, Nothing, AbstractSpreadsheetVerifier.SheetIndexType.Work) Then
                 Return False
             End If
 
@@ -57,7 +57,7 @@ Public Class Verifier5_6_3 : Inherits AbstractSpreadsheetVerifier
         End If
 
         'シート名が一致しているか確認
-        If Not IsSameString(workSheetIndex, answerSheetIndex, 20, "E", AbstractSpreadsheetVerifier.SheetIndexType.WORK_SHEET_INDEX) Then
+        If Not IsSameString(workSheetIndex, answerSheetIndex, 20, "E", AbstractSpreadsheetVerifier.SheetIndexType.Work) Then
             Return False
         End If
 
@@ -67,7 +67,7 @@ Public Class Verifier5_6_3 : Inherits AbstractSpreadsheetVerifier
         End If
 
         'シート名が一致しているか確認
-        If Not IsSameString(workSheetIndex, answerSheetIndex, 19, "F", AbstractSpreadsheetVerifier.SheetIndexType.WORK_SHEET_INDEX) Then
+        If Not IsSameString(workSheetIndex, answerSheetIndex, 19, "F", AbstractSpreadsheetVerifier.SheetIndexType.Work) Then
             Return False
         End If
 

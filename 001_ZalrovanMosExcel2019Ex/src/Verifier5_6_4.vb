@@ -8,11 +8,11 @@ Public Class Verifier5_6_4 : Inherits AbstractSpreadsheetVerifier
     Private Const TargetSheetName = "合否判定"
 
     ''' <summary>
-    ''' The pattern has no {0} placeholder, so String.Format returns it unchanged. Every row from 4
-    ''' to 18 is compared with the same B18, C18, D18 formula. Doubled quotes are escaped single
-    ''' quotes, and literal braces added here would need doubling.
+    ''' {0} is replaced by the row number, so each row from 4 to 18 is compared with its own B, C, D
+    ''' formula, in the stored form without "=". Doubled quotes are escaped single quotes, and
+    ''' literal braces added here would need doubling.
     ''' </summary>
-    Private ExpectedPatternList As New List(Of String)({"=IF(AND(B18>=240,OR(C18=""A"",D18=""A"")),""合格"",""不合格"")"})
+    Private ExpectedPatternList As New List(Of String)({"IF(AND(B{0}>=240,OR(C{0}=""A"",D{0}=""A"")),""合格"",""不合格"")"})
 
     ''' <summary>
     ''' 組み合わせて数式が追加されていることを確認する
@@ -67,7 +67,7 @@ Public Class Verifier5_6_4 : Inherits AbstractSpreadsheetVerifier
             Return False
         End If
 
-        If Not IsSameString(workSheetIndex, answerSheetIndex, 19, "E", AbstractSpreadsheetVerifier.SheetIndexType.WORK_SHEET_INDEX) Then
+        If Not IsSameString(workSheetIndex, answerSheetIndex, 19, "E", AbstractSpreadsheetVerifier.SheetIndexType.Work) Then
             Return False
         End If
 
@@ -75,7 +75,7 @@ Public Class Verifier5_6_4 : Inherits AbstractSpreadsheetVerifier
             Return False
         End If
 
-        If Not IsSameString(workSheetIndex, answerSheetIndex, 18, "F", AbstractSpreadsheetVerifier.SheetIndexType.WORK_SHEET_INDEX) Then
+        If Not IsSameString(workSheetIndex, answerSheetIndex, 18, "F", AbstractSpreadsheetVerifier.SheetIndexType.Work) Then
             Return False
         End If
 

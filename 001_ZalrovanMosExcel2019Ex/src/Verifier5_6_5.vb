@@ -18,7 +18,7 @@ Public Class Verifier5_6_5 : Inherits AbstractSpreadsheetVerifier
 
         For rowindex = 4 To 18
             '数式が存在すること
-            If Not IsSameFormulaA1(workSheetIndex, rowindex, Columnindex, Nothing, AbstractSpreadsheetVerifier.SheetIndexType.WORK_SHEET_INDEX) Then
+            If Not IsSameFormulaA1(workSheetIndex, rowindex, Columnindex, Nothing, AbstractSpreadsheetVerifier.SheetIndexType.Work) Then
                 Return False
             End If
 

@@ -8,7 +8,7 @@ Public Class Verifier2_2_1
     Protected Overrides Function VerifyInner() As Boolean
 
         Dim workSheetIndex = WorkDocument.GetSheetIndex(TargetSheetName)
-        Dim answerSheetIndex = WorkDocument.GetSheetIndex(TargetSheetName)
+        Dim answerSheetIndex = AnswerDocument.GetSheetIndex(TargetSheetName)
 
         ' Each of rows 5 to 12 in column B must match the answer in both style and alignment. The
         ' first mismatch fails.
@@ -32,7 +32,7 @@ Public Class Verifier2_2_1
     Protected Overrides Function VerifyInnerMistake() As Boolean
 
         Dim workSheetIndex = WorkDocument.GetSheetIndex(TargetSheetName)
-        Dim answerSheetIndex = WorkDocument.GetSheetIndex(TargetSheetName)
+        Dim answerSheetIndex = AnswerDocument.GetSheetIndex(TargetSheetName)
 
         ''A列 郵便番号
         If Not IsSameCellStyle(workSheetIndex, 6, SpreadsheetDocument.GetColumnNumberFromLetter("A"), answerSheetIndex) Then
@@ -54,7 +54,7 @@ Public Class Verifier2_2_1
 
         '列幅の設定Column>Style
         Dim workcolumns = WorkDocument.GetWorkSheet(workSheetIndex).Descendants(Of Columns)().FirstOrDefault()
-        Dim answercolumns = AnswerDocument.GetWorkSheet(workSheetIndex).Descendants(Of Columns)().FirstOrDefault()
+        Dim answercolumns = AnswerDocument.GetWorkSheet(answerSheetIndex).Descendants(Of Columns)().FirstOrDefault()
         Dim workcolumnList = workcolumns.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Column)()
         Dim answercolumnList = answercolumns.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Column)()
 

@@ -60,7 +60,7 @@ Public Class Verifier2_2_2
     ''' </summary>
     Protected Overrides Function VerifyInnerMistake() As Boolean
         Dim workSheetIndex = WorkDocument.GetSheetIndex(TargetSheetName)
-        Dim answerSheetIndex = WorkDocument.GetSheetIndex(TargetSheetName)
+        Dim answerSheetIndex = AnswerDocument.GetSheetIndex(TargetSheetName)
 
         ''A列 A12
         If Not IsSameCellStyle(workSheetIndex, 12, SpreadsheetDocument.GetColumnNumberFromLetter("A"), answerSheetIndex) Then

@@ -236,8 +236,8 @@ Public Class Verifier2_2_5
         For i As Integer = 0 To WorkChartData.Count - 1
             Dim workChartData2 = WorkChartData.Item(i)
             Dim answerChartData2 = AnswerChartData.Item(i)
-            Dim workLayoutId = workChartData2.Attributes.Item(LayoutId)
-            If workLayoutId Is Nothing OrElse workLayoutId.Value.Equals(answerChartData2.Attributes.Item(LayoutId).Value) = False Then
+            Dim workLayoutId = workChartData2.Attributes.ItemOf(LayoutId)
+            If workLayoutId Is Nothing OrElse workLayoutId.Value.Equals(answerChartData2.Attributes.ItemOf(LayoutId).Value) = False Then
                 Return False
             End If
         Next

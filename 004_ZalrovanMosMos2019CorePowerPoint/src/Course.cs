@@ -9,11 +9,12 @@ namespace Zalrovan.Mos.Mos2019.Core
 {
     /// <summary>
     /// コース。採点クラス VerifierA_B_C を持つプログラムの部品 (アセンブリ) 1 つが 1 コースで、
+    /// 採点クラスか設定クラス SettingsWorkerA_B_C のある課題 A-B-C を持つ。
     /// 課題ファイルはデータフォルダの中のアセンブリ名のフォルダに置く。
     /// </summary>
     public class Course
     {
-        private static readonly Regex VerifierName = new Regex(@"^Verifier(\d+)_(\d+)_(\d+)$");
+        private static readonly Regex TaskTypeName = new Regex(@"^(Verifier|SettingsWorker)(\d+)_(\d+)_(\d+)$");
 
         public Assembly Assembly { get; private set; }
         public string Name { get; private set; }
@@ -32,14 +33,17 @@ namespace Zalrovan.Mos.Mos2019.Core
             var title = assembly.GetCustomAttribute<AssemblyTitleAttribute>();
             course.Name = title == null || title.Title == "" ? assembly.GetName().Name : title.Title;
             var numbers = new List<int[]>();
+            bool hasVerifier = false;
             foreach (var type in GetLoadableTypes(assembly))
             {
-                var match = VerifierName.Match(type.Name);
-                if (!match.Success || type.IsAbstract || !typeof(AbstractVerifier).IsAssignableFrom(type)) continue;
-                numbers.Add(new[] { int.Parse(match.Groups[1].Value), int.Parse(match.Groups[2].Value), int.Parse(match.Groups[3].Value) });
+                var match = TaskTypeName.Match(type.Name);
+                if (!match.Success || type.IsAbstract) continue;
+                if (match.Groups[1].Value == "Verifier" && typeof(AbstractVerifier).IsAssignableFrom(type)) hasVerifier = true;
+                else if (!typeof(AbstractSettingsWorker).IsAssignableFrom(type)) continue;
+                numbers.Add(new[] { int.Parse(match.Groups[2].Value), int.Parse(match.Groups[3].Value), int.Parse(match.Groups[4].Value) });
             }
-            if (numbers.Count == 0) return null;
-            foreach (var n in numbers.OrderBy(n => n[0]).ThenBy(n => n[1]).ThenBy(n => n[2]))
+            if (!hasVerifier) return null;
+            foreach (var n in numbers.GroupBy(n => string.Join("-", n)).Select(g => g.First()).OrderBy(n => n[0]).ThenBy(n => n[1]).ThenBy(n => n[2]))
             {
                 var project = course.Projects.FirstOrDefault(p => p.ExamNo == n[0] && p.ProjectNo == n[1]);
                 if (project == null)

@@ -43,7 +43,7 @@ namespace Zalrovan.Mos.Mos2019.Core
             _courseBox.Items.AddRange(courses.ToArray());
             _courseBox.SelectedIndexChanged += (s, e) => ShowTasks();
             _practiceButton.Click += (s, e) => Run(() => Begin(new PracticeTestContent(SelectedTask)));
-            _realButton.Click += (s, e) => Run(() => Begin(new RealTestContent(SelectedCourse, SelectedTask.ProjectRow.ExamNo)));
+            _realButton.Click += (s, e) => Run(() => Begin(new RealTestContent(SelectedCourse.Projects.Where(p => p.ExamNo == SelectedTask.ProjectRow.ExamNo))));
             _nextButton.Click += (s, e) => Run(NextProject);
             _gradeButton.Click += (s, e) => Run(Grade);
             _settingsButton.Click += (s, e) => new SettingsForm().ShowDialog(this);

@@ -64,8 +64,10 @@ namespace Zalrovan.Mos.Mos2019.Core
             foreach (var task in Tasks) GradeTask(task);
         }
 
+        /// <summary>課題を採点する。採点クラスの無い課題 (設定クラスだけの課題) は採点しない</summary>
         protected void GradeTask(TaskRow task)
         {
+            if (task.ProjectRow.Course.GetTaskType("Verifier", task) == null) return;
             bool result = VerifierFactory.GetVerifier(task).Verify();
             Results[task] = result;
             FileUtility.WriteResultData(task.ProjectRow.Course.Name, task.Name, Mode, result);
@@ -105,9 +107,10 @@ namespace Zalrovan.Mos.Mos2019.Core
     {
         private readonly Dictionary<ProjectRow, Excel16Manager.Excel15Status> _lastStatuses = new Dictionary<ProjectRow, Excel16Manager.Excel15Status>();
 
-        public RealTestContent(Course course, int examNo) : base(TestMode.Real, course.Projects.Where(p => p.ExamNo == examNo).SelectMany(p => p.Tasks))
+        /// <summary>projects は試験 A のプロジェクト (メインウィンドウはその試験のすべてを渡す)</summary>
+        public RealTestContent(IEnumerable<ProjectRow> projects) : base(TestMode.Real, projects.SelectMany(p => p.Tasks))
         {
-            Projects = course.Projects.Where(p => p.ExamNo == examNo).ToList();
+            Projects = projects.ToList();
         }
 
         public List<ProjectRow> Projects { get; }
