@@ -133,14 +133,18 @@ namespace Zalrovan.Mos.Mos2019.Core
                 .PivotTableCacheDefinitionPart?.PivotCacheDefinition;
         }
 
-        /// <summary>シートのスライサー。シートの拡張にあるスライサー一覧の順。無ければ空</summary>
+        /// <summary>
+        /// シートのスライサー。シートの拡張にあるスライサー一覧 (ピボットテーブル用の x14、テーブル用の x15) の順。無ければ空
+        /// </summary>
         public IEnumerable<X14.Slicer> GetSlicers(int sheetIndex)
         {
             var part = GetWorkSheetPart(sheetIndex);
             if (part?.Worksheet == null) return new List<X14.Slicer>();
-            return part.Worksheet.Descendants<X14.SlicerRef>()
-                .Where(r => r.Id != null)
-                .Select(r => part.GetPartById(r.Id.Value) as SlicersPart)
+            const string relationships = "http://schemas.openxmlformats.org/officeDocument/2006/relationships";
+            return part.Worksheet.Descendants().Where(e => e.LocalName == "slicer")
+                .Select(e => e.GetAttributes().FirstOrDefault(a => a.LocalName == "id" && a.NamespaceUri == relationships).Value)
+                .Where(id => id != null)
+                .Select(id => part.GetPartById(id) as SlicersPart)
                 .Where(p => p?.Slicers != null)
                 .SelectMany(p => p.Slicers.Elements<X14.Slicer>()).ToList();
         }

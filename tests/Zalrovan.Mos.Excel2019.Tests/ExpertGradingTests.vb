@@ -1,0 +1,55 @@
+Imports System.IO
+Imports OfficeOpenXml
+
+''' <summary>
+''' Expert コースの課題を、プログラムと同じく練習 (PracticeTestContent) で始めて採点する。
+''' </summary>
+Public Class ExpertGradingTests
+
+  Private Shared Function Practise(task As TaskRow, fileName As String, saveLearnerBook As Action(Of String)) As Boolean
+    Dim practice As New PracticeTestContent(task)
+    practice.Start()
+    saveLearnerBook(PersonalFile(fileName))
+    Dim result = practice.Grade()(task)
+    File.Delete(PersonalFile(fileName))
+    Return result
+  End Function
+
+  <Fact>
+  Public Sub FormulaTaskAcceptsAListedFormOtherThanTheAnswers()
+    Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier3_3_2))
+    Dim task = GetTask(course, "3-3-2")
+    SaveBook(course.GetAnswerFile(task.ProjectRow).FullName, "料金計算", Sub(s) s.Cell("D4").FormulaA1 = "_xlfn.SWITCH(C4,""一般"",1,""会員"",2,""学生"",3)")
+    SaveBook(Path.Combine(course.Folder.FullName, "e3-3-2.xlsx"), "料金計算", Sub(s) s.Cell("C4").Value = "一般")
+
+    Assert.True(Practise(task, "e3-3-2.xlsx", Sub(p) SaveBook(p, "料金計算", Sub(s) s.Cell("D4").FormulaA1 = "_xlfn.SWITCH(C4,""学生"",3,""会員"",2,""一般"",1)")))
+    Assert.False(Practise(task, "e3-3-2.xlsx", Sub(p) SaveBook(p, "料金計算", Sub(s) s.Cell("D4").FormulaA1 = "IF(C4=""一般"",1,2)")))
+  End Sub
+
+  ''' <summary>請求書シートのブック。macroName があれば VBA の標準モジュールにそのマクロを書く (.xlsm)</summary>
+  Private Shared Sub SaveInvoice(path As String, macroName As String)
+    Using package As New ExcelPackage()
+      Dim sheet = package.Workbook.Worksheets.Add("請求書")
+      sheet.Cells("A4").Value = "御中"
+      sheet.View.ActiveCell = "B5"
+      If macroName IsNot Nothing Then
+        package.Workbook.CreateVBAProject()
+        package.Workbook.VbaProject.Modules.AddModule("Module1").Code = "Sub " & macroName & "()" & vbCrLf & "    Range(""A9:E13"").ClearContents" & vbCrLf & "End Sub" & vbCrLf
+      End If
+      package.SaveAs(New FileInfo(path))
+    End Using
+  End Sub
+
+  <Fact>
+  Public Sub MacroTaskReadsTheMacroNamesOfTheSavedXlsmThroughExcel()
+    Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier4_2_2))
+    Dim task = GetTask(course, "4-2-2")
+    SaveInvoice(course.GetAnswerFile(task.ProjectRow).FullName, Nothing)
+    SaveInvoice(Path.Combine(course.Folder.FullName, "e4-2-2.xlsm"), Nothing)
+
+    Assert.True(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoice(p, "データ消去")))
+    Assert.Contains("データ消去", Excel16Manager.Instance.LastStatus.WorkBookMacroNames)
+    Assert.False(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoice(p, "消去")))
+  End Sub
+
+End Class
