@@ -92,6 +92,8 @@ namespace Zalrovan.Mos.Mos2019.Core.Tests
             Assert.False(Run(book, book, p => p.Formula(-1, 1, 1, 0)));
             Assert.False(Run(book, book, p => p.Style(0, 1, 1, -1)));
             Assert.False(Run(book, book, p => p.Rules(-1, "A1:A3", 0)));
+            // 採点クラスの中の例外は × として数える
+            Assert.False(Run(book, book, p => p.Text(0, 0, 1, 1) ? throw new NullReferenceException() : true));
         }
 
         [Fact]

@@ -28,10 +28,18 @@ namespace Zalrovan.Mos.Mos2019.Core
         /// <summary>利用者の設定を退避し、課題の初期設定にして、最初のファイルを開く</summary>
         public void Start()
         {
-            TestManager.Instance.CurrentTestContent = this;
             ForEachWorker(Tasks, w => w.BackupSettings(AbstractSettingsWorker.RestoreMode.User));
             ForEachWorker(Tasks, w => w.RemoveSettings());
-            OpenFirst();
+            try
+            {
+                OpenFirst();
+            }
+            catch
+            {
+                RestoreUserSettings();
+                throw;
+            }
+            TestManager.Instance.CurrentTestContent = this;
         }
 
         protected abstract void OpenFirst();
@@ -49,11 +57,17 @@ namespace Zalrovan.Mos.Mos2019.Core
         {
             Finish();
             GradeInner();
+            RestoreUserSettings();
+            TestManager.Instance.CurrentTestContent = null;
+            return Results;
+        }
+
+        /// <summary>利用者の設定を戻し、退避を消す</summary>
+        private void RestoreUserSettings()
+        {
             ForEachWorker(Tasks, w => w.RestoreSettings(AbstractSettingsWorker.RestoreMode.User));
             ForEachWorker(Tasks, w => w.RemoveBackupSettings(AbstractSettingsWorker.RestoreMode.User));
             ForEachWorker(Tasks, w => w.RemoveBackupSettings(AbstractSettingsWorker.RestoreMode.Work));
-            TestManager.Instance.CurrentTestContent = null;
-            return Results;
         }
 
         /// <summary>開いているブックを保存して閉じる</summary>
