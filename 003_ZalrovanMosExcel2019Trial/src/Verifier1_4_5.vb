@@ -392,7 +392,7 @@ Public Class Verifier1_4_5
             '非共通の名前を持つグラフか、Idで比較
 
             If Not workProfies.Name.Value.Equals(NontargetGraph) Then
-                If workProfies.Id.Value.Equals(NonTargetGraphId) Then
+                If workProfies.Id.InnerText.Equals(NonTargetGraphId) Then
                     Return False
                 Else
                     ' The last anchor that is not excluded becomes the target.
