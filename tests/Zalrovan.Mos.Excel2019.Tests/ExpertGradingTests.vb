@@ -6,15 +6,6 @@ Imports OfficeOpenXml
 ''' </summary>
 Public Class ExpertGradingTests
 
-  Private Shared Function Practise(task As TaskRow, fileName As String, saveLearnerBook As Action(Of String)) As Boolean
-    Dim practice As New PracticeTestContent(task)
-    practice.Start()
-    saveLearnerBook(PersonalFile(fileName))
-    Dim result = practice.Grade()(task)
-    File.Delete(PersonalFile(fileName))
-    Return result
-  End Function
-
   <Fact>
   Public Sub FormulaTaskAcceptsAListedFormOtherThanTheAnswers()
     Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier3_3_2))

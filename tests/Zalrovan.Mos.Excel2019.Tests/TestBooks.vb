@@ -20,6 +20,16 @@ Friend Module TestBooks
     Return course.Tasks.First(Function(t) t.Name = name)
   End Function
 
+  ''' <summary>課題を練習で始め、受験者の操作の代わりに saveLearnerBook でドキュメントフォルダのブックを書き換えて採点する</summary>
+  Friend Function Practise(task As TaskRow, fileName As String, saveLearnerBook As Action(Of String)) As Boolean
+    Dim practice As New PracticeTestContent(task)
+    practice.Start()
+    saveLearnerBook(PersonalFile(fileName))
+    Dim result = practice.Grade()(task)
+    File.Delete(PersonalFile(fileName))
+    Return result
+  End Function
+
   ''' <summary>ドキュメントフォルダのファイル</summary>
   Friend Function PersonalFile(name As String) As String
     Return Path.Combine(FileUtility.GetPersonalDirectory().FullName, name)
