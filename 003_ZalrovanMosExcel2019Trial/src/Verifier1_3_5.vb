@@ -77,11 +77,11 @@ Public Class Verifier1_3_5
             End If
 
             '集約行のラベル
-            If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(answerTableColumn.TotalsRowLabel, workTableColumn.TotalsRowLabel, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(answerTableColumn.TotalsRowLabel, workTableColumn?.TotalsRowLabel, Nothing) Then
                 Return False
             End If
             '集約行の関数、計算の種類
-            If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of TotalsRowFunctionValues))(answerTableColumn.TotalsRowFunction, workTableColumn.TotalsRowFunction, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of TotalsRowFunctionValues))(answerTableColumn.TotalsRowFunction, workTableColumn?.TotalsRowFunction, Nothing) Then
                 Return False
             End If
 
