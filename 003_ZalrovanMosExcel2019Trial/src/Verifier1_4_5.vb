@@ -42,9 +42,9 @@ Public Class Verifier1_4_5
 
         'グラフ内の特定グラフ以外のグラフを取り出す
         Dim workTargetChart As New Chart
-        ' The last chart whose title differs from the excluded title becomes the target.
+        ' The last chart whose title differs from the excluded title, or that has no title, becomes the target.
         For Each work In workChart
-            If work.Title.InnerText = NontargetGraphName Then
+            If work.Title?.InnerText = NontargetGraphName Then
             Else
                 If workTargetChart Is Nothing Then
                     Return False
