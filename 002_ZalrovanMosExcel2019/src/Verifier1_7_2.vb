@@ -45,6 +45,7 @@ Public Class Verifier1_7_2
         ' Tables are found by their exact reference text, so a table resized away from A4:H26 is
         ' not matched.
         Dim workTable As Table = workTables.FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
+        If workTable Is Nothing Then Return False
 
         Dim answerTables As List(Of Table) = AnswerDocument.GetTables(answerSheetIndex)
         Dim answerTable As Table = answerTables.FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
