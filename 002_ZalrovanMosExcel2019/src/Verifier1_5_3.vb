@@ -30,7 +30,7 @@ Public Class Verifier1_5_3
         Dim answerPgSetup = AnswerDocument.GetPageSetup(answerSheetIndex)
 
         ' The fit-to-page flag is read from these properties, so their absence fails the check.
-        If workSheetPrp Is Nothing Then
+        If workSheetPrp Is Nothing OrElse workSheetPrp.PageSetupProperties Is Nothing Then
             Return False
         End If
 
