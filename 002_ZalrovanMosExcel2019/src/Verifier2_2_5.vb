@@ -49,6 +49,9 @@ Public Class Verifier2_2_5
         Dim verifier As AbstractVerifier = VerifierFactory.GetVerifier(TaskRow)
 
         Dim workxml = ReadZip(ReadFileInfoWork.FullName)
+        If workxml Is Nothing Then
+            Return False
+        End If
         Dim answerxml = ReadZip(verifier.AnswerFile.FullName)
 
         ''チャートがある場合は同じか比較
@@ -272,6 +275,9 @@ Public Class Verifier2_2_5
 
             Dim AnswerOneNode = AnswerNodes.Item(i)
             Dim WorkOneNode = WorkNodes.Item(i)
+            If WorkOneNode Is Nothing Then
+                Return False
+            End If
 
             ''属性確認
             For j As Integer = 0 To AnswerOneNode.Attributes.Count - 1
@@ -279,7 +285,7 @@ Public Class Verifier2_2_5
                 Dim WorkOneAttribute = WorkOneNode.Attributes.Item(j)
 
                 ''属性の値確認
-                If WorkOneAttribute.Value.Equals(AnswerOneAttribute.Value) = False Then
+                If WorkOneAttribute Is Nothing OrElse WorkOneAttribute.Value.Equals(AnswerOneAttribute.Value) = False Then
                     Return False
                 End If
             Next
