@@ -13,11 +13,11 @@ Public Class Verifier2_3_1
                 _expectedFormulaBaseList = New List(Of String) From {
                                     "CONCAT([@LastName],"" "",[@FirstName])",
                                     "CONCATENATE ([@LastName],"" "",[@FirstName])",
-                                    "CONCATENATE(テーブル1[[#ThisRow],[LastName]],"""",テーブル1[[#ThisRow],[FirstName]])",
+                                    "CONCATENATE(テーブル1[[#ThisRow],[LastName]],"" "",テーブル1[[#ThisRow],[FirstName]])",
                                     "TEXTJOIN("" "",TRUE,[@LastName],[@FirstName])",
                                     "TEXTJOIN("" "",,[@LastName],[@FirstName])",
-                                    "_xlfn.TEXTJOIN("""",TRUE,テーブル1[[#ThisRow],[LastName]],テーブル1[[#ThisRow],[FirstName]])",
-                                    "_xlfn.TEXTJOIN("""",,テーブル1[[#ThisRow],[LastName]],テーブル1[[#ThisRow],[FirstName]])"
+                                    "_xlfn.TEXTJOIN("" "",TRUE,テーブル1[[#ThisRow],[LastName]],テーブル1[[#ThisRow],[FirstName]])",
+                                    "_xlfn.TEXTJOIN("" "",,テーブル1[[#ThisRow],[LastName]],テーブル1[[#ThisRow],[FirstName]])"
                                     }
             End If
             Return _expectedFormulaBaseList
