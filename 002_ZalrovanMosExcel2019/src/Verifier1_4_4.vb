@@ -15,6 +15,9 @@ Public Class Verifier1_4_4
 
         Dim workCategoryAxises = WorkDocument.GetCategoryAxises(workSheetIndex).FirstOrDefault()
         Dim workValueAxises = WorkDocument.GetValueAxis(workSheetIndex).FirstOrDefault()
+        If workCategoryAxises Is Nothing OrElse workValueAxises Is Nothing Then
+            Return False
+        End If
 
         Dim answerCategoryAxises = AnswerDocument.GetCategoryAxises(answerSheetIndex).FirstOrDefault()
         Dim answerValueAxises = AnswerDocument.GetValueAxis(answerSheetIndex).FirstOrDefault()
