@@ -55,6 +55,9 @@ Public Class Verifier2_2_1
         '列幅の設定Column>Style
         Dim workcolumns = WorkDocument.GetWorkSheet(workSheetIndex).Descendants(Of Columns)().FirstOrDefault()
         Dim answercolumns = AnswerDocument.GetWorkSheet(answerSheetIndex).Descendants(Of Columns)().FirstOrDefault()
+        If workcolumns Is Nothing Then
+            Return False
+        End If
         Dim workcolumnList = workcolumns.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Column)()
         Dim answercolumnList = answercolumns.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Column)()
 
