@@ -84,20 +84,20 @@ Public Class Verifier4_7_2
             End If
 
             '列ごとの集計行のラベル文字同じか
-            If Not IsSameVal_OpenXmlSimpleType(column.TotalsRowLabel, workColumn.TotalsRowLabel, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(column.TotalsRowLabel, workColumn?.TotalsRowLabel, Nothing) Then
                 Return False
             End If
 
 
             '列ごとの集計関数が同じか
-            If Not IsSameVal_OpenXmlSimpleType(column.TotalsRowFunction, workColumn.TotalsRowFunction, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(column.TotalsRowFunction, workColumn?.TotalsRowFunction, Nothing) Then
 
                 '対象列で数値の個数の場合はOKとする。
                 If workColumn.Name.Value.Equals(BasicTraining) OrElse workColumn.Name.Value.Equals(AppliedTraining) Then
                     ' For the two named columns, a function that differs from the answer is
                     ' still accepted if it is CountNumbers. Every other column must match
                     ' exactly.
-                    If workColumn.TotalsRowFunction.Value <> TotalsRowFunctionValues.CountNumbers Then
+                    If workColumn.TotalsRowFunction Is Nothing OrElse workColumn.TotalsRowFunction.Value <> TotalsRowFunctionValues.CountNumbers Then
                         Return False
                     End If
 
@@ -109,8 +109,8 @@ Public Class Verifier4_7_2
 
         Next
 
-        ' Passing requires every answer column to match by name, whatever order the columns
-        ' are in.
+        ' Passing requires every answer column with a total label or function to match by
+        ' name, whatever order the columns are in.
         Return True
     End Function
 

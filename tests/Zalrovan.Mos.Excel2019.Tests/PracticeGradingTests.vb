@@ -1,5 +1,6 @@
 Imports System.IO
 Imports ClosedXML.Excel
+Imports OfficeOpenXml
 
 ''' <summary>
 ''' Excel 2019 コースと体験版コースの課題 1-2-3 を、プログラムと同じく練習 (PracticeTestContent) で始めて採点する。
@@ -36,6 +37,32 @@ Public Class PracticeGradingTests
     Assert.EndsWith(vbTab & "1-2-3" & vbTab & "Practice" & vbTab & "○", lines(0))
     Assert.EndsWith(vbTab & "1-2-3" & vbTab & "Practice" & vbTab & "×", lines(1))
     File.Delete(PersonalFile("e1-2-3.xlsx"))
+  End Sub
+
+  ''' <summary>ランキング分析シートの A2:L16 の集計行付きのテーブル。1 列目の見出しは firstHeader、12 列目は sum なら合計</summary>
+  Private Shared Sub SaveRanking(path As String, firstHeader As String, sum As Boolean)
+    Using package As New ExcelPackage()
+      Dim sheet = package.Workbook.Worksheets.Add("ランキング分析")
+      For column = 1 To 12
+        sheet.Cells(2, column).Value = If(column = 1, firstHeader, "列" & column)
+      Next
+      Dim table = sheet.Tables.Add(sheet.Cells("A2:L15"), "ランキング")
+      table.ShowTotal = True
+      If sum Then table.Columns(11).TotalsRowFunction = OfficeOpenXml.Table.RowFunctions.Sum
+      package.SaveAs(New FileInfo(path))
+    End Using
+  End Sub
+
+  <Fact>
+  Public Sub TotalRowTaskIgnoresTheNameOfAColumnWithoutTotals()
+    Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019.Verifier4_7_2))
+    Dim task = GetTask(course, "4-7-2")
+    SaveRanking(course.GetAnswerFile(task.ProjectRow).FullName, "列1", True)
+    SaveRanking(Path.Combine(course.Folder.FullName, "e4-7-2.xlsx"), "列1", False)
+
+    ' 集計の無い列の見出しが模範解答と違っても、集計行が同じなら ○
+    Assert.True(Practise(task, "e4-7-2.xlsx", Sub(p) SaveRanking(p, "店舗", True)))
+    Assert.False(Practise(task, "e4-7-2.xlsx", Sub(p) SaveRanking(p, "店舗", False)))
   End Sub
 
 End Class
