@@ -59,7 +59,7 @@ Public Class Verifier4_7_4
             Dim answerSeries As RadarChartSeries = answerSeriesList(i)
 
             '比較元となるイメージシートの見出し取得
-            If workSeries.SeriesText.StringReference.Formula.InnerText <> answerSeries.SeriesText.StringReference.Formula.InnerText Then
+            If workSeries.SeriesText?.StringReference?.Formula?.InnerText <> answerSeries.SeriesText.StringReference.Formula.InnerText Then
                 ' Names, categories and values are compared as the text of their reference
                 ' formulas, not as the values shown. The same data reached through a different
                 ' range fails.
@@ -67,12 +67,12 @@ Public Class Verifier4_7_4
             End If
 
             '分類項目（軸ラベルシリーズ）が異なる場合はNG
-            If workSeries.Elements(Of CategoryAxisData).FirstOrDefault.StringReference.Formula.InnerText <> answerSeries.Elements(Of CategoryAxisData).FirstOrDefault.StringReference.Formula.InnerText Then
+            If workSeries.Elements(Of CategoryAxisData).FirstOrDefault?.StringReference?.Formula?.InnerText <> answerSeries.Elements(Of CategoryAxisData).FirstOrDefault.StringReference.Formula.InnerText Then
                 Return False
             End If
 
             '第1目盛単位シリーズを比較
-            If workSeries.Elements(Of Values).FirstOrDefault.NumberReference.Formula.InnerText <> answerSeries.Elements(Of Values).FirstOrDefault.NumberReference.Formula.InnerText Then
+            If workSeries.Elements(Of Values).FirstOrDefault?.NumberReference?.Formula?.InnerText <> answerSeries.Elements(Of Values).FirstOrDefault.NumberReference.Formula.InnerText Then
                 Return False
             End If
 
