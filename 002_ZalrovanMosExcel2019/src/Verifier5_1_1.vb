@@ -70,7 +70,7 @@ Public Class Verifier5_1_1
         Dim workTable As Table = WorkDocument.GetTables(workSheetIndex).FirstOrDefault
         Dim answerTable As Table = AnswerDocument.GetTables(answerSheetIndex).FirstOrDefault
 
-        Dim workColumns = workTable.TableColumns.Elements(Of TableColumn)()
+        Dim workColumns = workTable?.TableColumns.Elements(Of TableColumn)()
         Dim answerColumns = answerTable.TableColumns.Elements(Of TableColumn)()
 
         If workColumns Is Nothing Then
@@ -97,9 +97,12 @@ Public Class Verifier5_1_1
         Dim answerDifferentialFormat As Stylesheet = AnswerDocument.GetStyleSheet
 
         'ユーザー定義表示形式を設定している列の判定
-        If workColumn.DataCellStyle Is Nothing OrElse Not workColumn.DataCellStyle.Value.Equals(answerColumn.DataCellStyle.Value) Then
+        If workColumn.DataCellStyle Is Nothing OrElse Not workColumn.DataCellStyle.Value.Equals(answerColumn.DataCellStyle?.Value) Then
 
             'カスタム表示形式(微調整が入ると分かりいずらいので必ずカスタム形式指定とする)
+            If workColumn.DataFormatId Is Nothing Then
+                Return False
+            End If
             Dim formatId As UInt32 = workColumn.DataFormatId
 
             '定義判定
@@ -110,6 +113,9 @@ Public Class Verifier5_1_1
             Dim nf = formats.ElementAtOrDefault(CInt(formatId)).Elements(Of NumberingFormat).FirstOrDefault
 
             'パーセント表示形式を定義していない場合はNG
+            If nf Is Nothing Then
+                Return False
+            End If
             If Not ExpectedPercentFormats.Contains(nf.FormatCode.Value) Then
                 Return False
             End If
