@@ -31,6 +31,10 @@ Public Class Verifier5_2_4
         Dim answerTables As List(Of Table) = AnswerDocument.GetTables(answerSheetIndex)
         Dim answerTable = answerTables.FirstOrDefault(Function(t) t.Reference.Value.Equals(PracticeTargetAddress))
 
+        If workTable Is Nothing Then
+            Return False
+        End If
+
         ' Only the table name is compared, so a differing sort, filter or style on the same table
         ' still passes.
         If Not IsSameVal_OpenXmlSimpleType(workTable.Name, answerTable.Name) Then
