@@ -171,7 +171,7 @@ Public Class Verifier5_3_5
                                 ' A different font colour still passes when the work RGB string
                                 ' equals FF9C6500 exactly. String.Equals is case-sensitive, so
                                 ' "ff9c6500" fails.
-                                If Not workFont.Color.Rgb.Value.Equals(expectedFontColor) Then
+                                If Not expectedFontColor.Equals(workFont?.Color?.Rgb?.Value) Then
                                     Return False
                                 End If
                             End If
