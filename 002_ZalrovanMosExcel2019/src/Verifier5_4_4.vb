@@ -41,7 +41,7 @@ Public Class Verifier5_4_4
         Dim workSheetIndex As Integer = WorkDocument.GetSheetIndex(TargetSheetName)
         Dim answerSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
 
-        Dim workDrawingPart As DrawingsPart = WorkDocument.GetWorkSheetPart(workSheetIndex).DrawingsPart
+        Dim workDrawingPart As DrawingsPart = WorkDocument.GetWorkSheetPart(workSheetIndex)?.DrawingsPart
         Dim answerDrawingPart As DrawingsPart = AnswerDocument.GetWorkSheetPart(answerSheetIndex).DrawingsPart
         ' Only the candidate's drawing is checked for absence. The answer workbook is expected to
         ' have a drawing, a chart part and the same tags.
@@ -68,8 +68,9 @@ Public Class Verifier5_4_4
             If workLayoutId Is Nothing OrElse Not answerNode.Attributes(LayoutId).Value.Equals(workLayoutId.Value) Then Return False
         Next
 
-        ' The keys are tag names, so each key holds one value. Only the first cx:data is read, and
-        ' a second cx:strDim, cx:numDim or cx:f makes Add throw instead of returning False.
+        ' The keys are tag names, so each key holds one value. Only the first cx:data is read, a
+        ' second cx:strDim or cx:numDim makes Add throw instead of returning False, and of several
+        ' cx:f the last one is kept.
         Dim workDictionary As SortedDictionary(Of String, String) = GetDefinedNameDictionary(workChartEx.OpenXmlPart)
         Dim answerDictionary As SortedDictionary(Of String, String) = GetDefinedNameDictionary(answerChartEx.OpenXmlPart)
         If Not IsSameDefinedname(workDictionary, answerDictionary) Then Return False
@@ -105,7 +106,8 @@ Public Class Verifier5_4_4
 
         Dim workSheetIndex As Integer = WorkDocument.GetSheetIndex(TargetSheetName)
 
-        Dim workDrawingPart As DrawingsPart = WorkDocument.GetWorkSheetPart(workSheetIndex).DrawingsPart
+        Dim workDrawingPart As DrawingsPart = WorkDocument.GetWorkSheetPart(workSheetIndex)?.DrawingsPart
+        If workDrawingPart Is Nothing Then Return False
         Dim workTwoCellAnchor As TwoCellAnchor = workDrawingPart.RootElement.Descendants(Of TwoCellAnchor)().FirstOrDefault()
         If workTwoCellAnchor Is Nothing Then Return False
 
@@ -136,10 +138,10 @@ Public Class Verifier5_4_4
             If colId < _column - 1 OrElse colOffset >= allowCenterColOffset Then Return False
         End If
 
-        ' Any start row below the target row fails here with no offset tolerance. Rows at or above
-        ' it pass.
+        ' A start in or above the target row passes. One row below passes only with an offset below
+        ' allowCenterRowOffset, and anything further down fails.
         If rowId > _row Then
-            If rowId > _row - 1 OrElse rowOffset >= allowCenterRowOffset Then Return False
+            If rowId > _row + 1 OrElse rowOffset >= allowCenterRowOffset Then Return False
         End If
 
         Return True
@@ -155,7 +157,9 @@ Public Class Verifier5_4_4
         Dim xmlDoc As New XmlDocument()
         ' Every call loads the part into a fresh XmlDocument, so each tag lookup re-reads and
         ' re-parses the whole part.
-        xmlDoc.Load(openXmlPart.GetStream())
+        Using stream As IO.Stream = openXmlPart.GetStream()
+            xmlDoc.Load(stream)
+        End Using
         Dim result As New List(Of T)
         Dim xmlNodeList As XmlNodeList = xmlDoc.GetElementsByTagName(tagName)
         Dim r As ConstructorInfo = GetType(T).GetConstructor(New List(Of Type) From {
@@ -176,7 +180,9 @@ Public Class Verifier5_4_4
         If openXmlPart Is Nothing Then Throw New ArgumentNullException()
         If String.IsNullOrEmpty(tagName) Then Throw New ArgumentNullException()
         Dim xmlDoc As New XmlDocument()
-        xmlDoc.Load(openXmlPart.GetStream())
+        Using stream As IO.Stream = openXmlPart.GetStream()
+            xmlDoc.Load(stream)
+        End Using
         Dim xmlNodeList As XmlNodeList = xmlDoc.GetElementsByTagName(tagName)
         Return xmlNodeList
     End Function
@@ -211,7 +217,7 @@ Public Class Verifier5_4_4
                 For Each dataNode As XmlNode In dataNodes
                     Select Case dataNode.Name
                         Case TagCxFormula
-                            result.Add(TagCxFormula, dataNode.InnerText)
+                            result(TagCxFormula) = dataNode.InnerText
                     End Select
                 Next
             Next
@@ -242,8 +248,9 @@ Public Class Verifier5_4_4
         Dim answerSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
 
         For Each workKvp As KeyValuePair(Of String, String) In workDictionary
-            ' The indexer throws KeyNotFoundException when the answer lacks a key the work file
-            ' has. An empty answer value skips that key.
+            ' A key the work file has and the answer lacks fails. An empty answer value skips that
+            ' key.
+            If Not answerDictionary.ContainsKey(workKvp.Key) Then Return False
             Dim answerValue As String = answerDictionary(workKvp.Key)
             If String.IsNullOrEmpty(answerValue) Then
                 Continue For
