@@ -70,8 +70,9 @@ Public Class Verifier5_5_2
         Dim answerCategoryAxisData = answerChart.Descendants(Of CategoryAxisData)().FirstOrDefault()
         ' Categories are read only through StringReference, and values further down only through
         ' NumberReference.
-        Dim workCategoryFormula As String = workCategoryAxisData.StringReference.Formula.Text
+        Dim workCategoryFormula As String = workCategoryAxisData?.StringReference?.Formula?.Text
         Dim answerCategoryFormula As String = answerCategoryAxisData.StringReference.Formula.Text
+        If workCategoryFormula Is Nothing Then Return False
         If workCategoryFormula.Equals(answerCategoryFormula) Then
             'Nothing to do
         Else
@@ -80,8 +81,9 @@ Public Class Verifier5_5_2
 
         Dim workValues = workChart.Descendants(Of Values)().FirstOrDefault()
         Dim answerValues = answerChart.Descendants(Of Values)().FirstOrDefault()
-        Dim workValueFormula As String = workValues.NumberReference.Formula.Text
+        Dim workValueFormula As String = workValues?.NumberReference?.Formula?.Text
         Dim answerValueFormula As String = answerValues.NumberReference.Formula.Text
+        If workValueFormula Is Nothing Then Return False
         If workValueFormula.Equals(answerValueFormula) Then
             'Nothing to do
         Else
