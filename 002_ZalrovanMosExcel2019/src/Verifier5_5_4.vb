@@ -16,7 +16,7 @@ Public Class Verifier5_5_4
     ''' </summary>
     Protected Overrides Function VerifyInner() As Boolean
 
-        Dim workSheet As Chartsheet = WorkDocument.Document.WorkbookPart.ChartsheetParts.FirstOrDefault().Chartsheet
+        Dim workSheet As Chartsheet = WorkDocument.Document.WorkbookPart.ChartsheetParts.FirstOrDefault()?.Chartsheet
         Dim answerSheet As Chartsheet = AnswerDocument.Document.WorkbookPart.ChartsheetParts.FirstOrDefault().Chartsheet
 
         If workSheet Is Nothing Then Return False
