@@ -119,12 +119,14 @@ namespace Zalrovan.Mos.Mos2019.Core.Tests
         }
 
         [Fact]
-        public void FormulasIgnoreSpacesCaseAndEqualsSignButKeepPrefixes()
+        public void FormulasIgnoreSpacesOutsideStringsCaseAndEqualsSignButKeepPrefixes()
         {
             string work = Book(F("A1", "SUM( A2 , A3 )"), F("A2", "_xlfn.CONCAT(B1,\" \")"), F("A3", "SUM(B1:B2*C1:C2)", S.CellFormulaValues.Array, "A3"));
             string other = Book();
             Assert.True(Run(work, other, p => p.Formula(0, 1, 1, 0, new List<string> { "=sum(a2,a3)" })));
-            Assert.True(Run(work, other, p => p.Formula(0, 2, 1, 0, new List<string> { "_xlfn.CONCAT(B1,\"\")" })));
+            Assert.True(Run(work, other, p => p.Formula(0, 2, 1, 0, new List<string> { "_xlfn.CONCAT( B1 ,\" \")" })));
+            // 文字列の中の空白は残す
+            Assert.False(Run(work, other, p => p.Formula(0, 2, 1, 0, new List<string> { "_xlfn.CONCAT(B1,\"\")" })));
             Assert.False(Run(work, other, p => p.Formula(0, 2, 1, 0, new List<string> { "CONCAT(B1,\"\")" })));
             Assert.True(Run(work, other, p => p.Formula(0, 3, 1, 0, new List<string> { "{SUM(B1:B2*C1:C2)}" })));
             Assert.False(Run(work, other, p => p.Formula(0, 3, 1, 0, new List<string> { "SUM(B1:B2*C1:C2)" })));

@@ -22,7 +22,7 @@ namespace Zalrovan.Mos.Mos2019.Core
 
         /// <summary>
         /// 数式が同じなら True。expectedFormulas のどれか、または解答の数式と一致すれば正解。
-        /// "=" を除き、空白を除き、大文字小文字を区別せずに比べる。両方とも数式が無ければ True
+        /// "=" を除き、文字列 ("…") の外の空白を除き、大文字小文字を区別せずに比べる。両方とも数式が無ければ True
         /// </summary>
         protected bool IsSameFormulaA1(int workSheetIndex, int row, int column, int answerSheetIndex, List<string> expectedFormulas = null)
         {
@@ -48,7 +48,12 @@ namespace Zalrovan.Mos.Mos2019.Core
         private static string NormalizeFormula(string formula)
         {
             if (formula == null) return "";
-            string text = new string(formula.Where(c => c != ' ' && c != '\t' && c != '\r' && c != '\n').ToArray()).ToUpperInvariant();
+            bool quoted = false;
+            string text = new string(formula.Where(c =>
+            {
+                if (c == '"') quoted = !quoted;
+                return quoted || (c != ' ' && c != '\t' && c != '\r' && c != '\n');
+            }).ToArray()).ToUpperInvariant();
             if (text.StartsWith("{=")) return "{" + text.Substring(2);
             return text.StartsWith("=") ? text.Substring(1) : text;
         }
