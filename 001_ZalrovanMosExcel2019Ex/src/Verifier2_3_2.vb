@@ -60,6 +60,7 @@ Public Class Verifier2_3_2
 		' Only the first cols element of each sheet is read.
 		Dim workColumns = WorkDocument.GetWorkSheet(workSheetIndex).Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Columns).FirstOrDefault()
 		Dim answerColumns = AnswerDocument.GetWorkSheet(answerSheetIndex).Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Columns).FirstOrDefault()
+		If workColumns Is Nothing Then Return False
 
 		Dim workColCols = workColumns.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Column)()
 		Dim answerColCols = answerColumns.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Column)()
