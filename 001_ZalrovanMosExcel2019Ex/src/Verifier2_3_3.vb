@@ -50,10 +50,11 @@ Public Class Verifier2_3_3
 
 
 		'判断☆	エラーメッセージ
-		Dim workErrorString = workDV.Error.Value.Replace("_x000a_", "")
+		Dim workErrorString = If(workDV.Error Is Nothing, "", workDV.Error.Value).Replace("_x000a_", "")
 		' _x000a_ is the escaped line feed in the stored message. It is removed on both sides,
-		' so line breaks in the error message do not change the result.
-		Dim answerErrorString = answerDV.Error.Value.Replace("_x000a_", "")
+		' so line breaks in the error message do not change the result. A rule with no error
+		' message counts as one with an empty message.
+		Dim answerErrorString = If(answerDV.Error Is Nothing, "", answerDV.Error.Value).Replace("_x000a_", "")
 		' String.Equals here is ordinal and case-sensitive.
 		If Not workErrorString.Equals(answerErrorString) Then
 			Return False

@@ -43,4 +43,27 @@ Public Class ExpertGradingTests
     Assert.False(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoice(p, "消去")))
   End Sub
 
+  ''' <summary>アンケートデータシートの F1:J1048576 に 1 から 5 の整数の入力規則を置いたブック。errorMessage が Nothing ならエラーメッセージを書かない</summary>
+  Private Shared Sub SaveValidation(path As String, errorMessage As String)
+    Using package As New ExcelPackage()
+      Dim rule = package.Workbook.Worksheets.Add("アンケートデータ").DataValidations.AddIntegerValidation("F1:J1048576")
+      rule.Operator = DataValidation.ExcelDataValidationOperator.between
+      rule.Formula.Value = 1
+      rule.Formula2.Value = 5
+      If errorMessage IsNot Nothing Then rule.Error = errorMessage
+      package.SaveAs(New FileInfo(path))
+    End Using
+  End Sub
+
+  <Fact>
+  Public Sub DataValidationTaskComparesAMissingErrorMessageAsAnEmptyOne()
+    Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier2_3_3))
+    Dim task = GetTask(course, "2-3-3")
+    SaveValidation(course.GetAnswerFile(task.ProjectRow).FullName, Nothing)
+    SaveValidation(Path.Combine(course.Folder.FullName, "e2-3-3.xlsx"), Nothing)
+
+    Assert.True(Practise(task, "e2-3-3.xlsx", Sub(p) SaveValidation(p, Nothing)))
+    Assert.False(Practise(task, "e2-3-3.xlsx", Sub(p) SaveValidation(p, "1 から 5 を入力")))
+  End Sub
+
 End Class
