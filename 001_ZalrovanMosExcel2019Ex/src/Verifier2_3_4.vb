@@ -18,6 +18,7 @@ Public Class Verifier2_3_4
 		' Only the first chart on each sheet is examined.
 		Dim workChart = WorkDocument.GetCharts(workSheetIndex).FirstOrDefault()
 		Dim answerChart = AnswerDocument.GetCharts(answerSheetIndex).FirstOrDefault()
+		If workChart Is Nothing Then Return False
 
 		'データが正しいか
 		Dim workRadarChart = workChart.PlotArea.GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.RadarChart)()
