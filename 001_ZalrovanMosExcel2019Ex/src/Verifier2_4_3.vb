@@ -36,6 +36,9 @@ Public Class Verifier2_4_3
 
 		Dim workSheetIndex = WorkDocument.GetSheetIndex(TargetSheetName)
 		Dim answerSheetIndex = AnswerDocument.GetSheetIndex(TargetSheetName)
+		If workSheetIndex < 0 Then
+			Return False
+		End If
 
 		' ワークシートに紐づく描画パーツ（DrawingsPart）を取得
 		Dim workDrawing = WorkDocument.GetWorkSheetPart(workSheetIndex).DrawingsPart
@@ -46,11 +49,14 @@ Public Class Verifier2_4_3
 			Return False
 		End If
 
-		' 描画パーツからChartPart、ChartExPartを取得
-		Dim workChartEx = workDrawing.Parts.FirstOrDefault.OpenXmlPart
-		' The first part related to the drawing is used as the extended chart. Its XML is read
-		' by tag name, not through typed SDK classes.
-		Dim answerChartEx = answerDrawing.Parts.FirstOrDefault.OpenXmlPart
+		' 描画パーツからChartExPartを取得
+		Dim workChartEx = workDrawing.ExtendedChartParts.FirstOrDefault
+		' The first extended chart part related to the drawing is used. Its XML is read by tag
+		' name, not through typed SDK classes.
+		Dim answerChartEx = answerDrawing.ExtendedChartParts.FirstOrDefault
+		If workChartEx Is Nothing Then
+			Return False
+		End If
 
 		' ChartExPartから cx:series タグの一覧を取得
 		Dim workSeriesList = GetXmlNodeListByTagName(workChartEx, TagCxSeries)
@@ -158,7 +164,9 @@ Public Class Verifier2_4_3
 
 		Dim doc As New Xml.XmlDocument
 		' Each call reads and parses the whole part again.
-		doc.Load(openXmlPart.GetStream)
+		Using stream = openXmlPart.GetStream
+			doc.Load(stream)
+		End Using
 
 		Dim elements As New List(Of T)
 		' XmlDocument.GetElementsByTagName matches the qualified name, prefix included. So
@@ -188,7 +196,9 @@ Public Class Verifier2_4_3
 		End If
 
 		Dim doc As New Xml.XmlDocument
-		doc.Load(openXmlPart.GetStream)
+		Using stream = openXmlPart.GetStream
+			doc.Load(stream)
+		End Using
 
 		Dim nodelist As Xml.XmlNodeList = doc.GetElementsByTagName(tagName)
 		Return nodelist
@@ -253,8 +263,8 @@ Public Class Verifier2_4_3
 	End Function
 
 	''' <summary>
-	''' Only keys on the learner side are walked. A key missing from the answer throws
-	''' KeyNotFoundException, and an empty answer value fails.
+	''' Only keys on the learner side are walked. A key missing from the answer, or an empty
+	''' answer value, fails.
 	''' </summary>
 	Private Function IsSameDefinedname(ByVal workDictionary As SortedDictionary(Of String, String), ByVal answerDictionary As SortedDictionary(Of String, String)) As Boolean
 		Dim workSheetIndex = WorkDocument.GetSheetIndex(TargetSheetName)
@@ -262,6 +272,7 @@ Public Class Verifier2_4_3
 
 		For Each itemWork In workDictionary
 			Dim definedNameStrWork = itemWork
+			If Not answerDictionary.ContainsKey(definedNameStrWork.Key) Then Return False
 			Dim definedNameStrAnswer = answerDictionary(definedNameStrWork.Key)
 
 			If String.IsNullOrEmpty(definedNameStrAnswer) Then
@@ -271,6 +282,7 @@ Public Class Verifier2_4_3
 			' 名前の定義はシートスコープ内で検索する
 			Dim workDefinedName = WorkDocument.GetDefinedNames(workSheetIndex).FirstOrDefault(Function(d) d.Name.Value.Equals(definedNameStrWork.Value))
 			Dim answerDefinedName = AnswerDocument.GetDefinedNames(answerSheetIndex).FirstOrDefault(Function(d) d.Name.Value.Equals(definedNameStrAnswer))
+			If workDefinedName Is Nothing Then Return False
 
 			' The reference text of each defined name is compared, not the name itself.
 			' Different names pointing at the same range therefore pass.

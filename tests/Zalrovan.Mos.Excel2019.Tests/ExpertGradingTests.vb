@@ -66,4 +66,30 @@ Public Class ExpertGradingTests
     Assert.False(Practise(task, "e2-3-3.xlsx", Sub(p) SaveValidation(p, "1 から 5 を入力")))
   End Sub
 
+  ''' <summary>個人成績シートに拡張グラフ (cx) を置いたブック。withPicture なら描画の最初の部品を画像にする</summary>
+  Private Shared Sub SaveChartEx(path As String, withPicture As Boolean)
+    SaveBook(path, "個人成績", Sub(s) s.Cell("A1").Value = "氏名")
+    Using book = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(path, True)
+      Dim drawing = book.WorkbookPart.WorksheetParts.First().AddNewPart(Of DocumentFormat.OpenXml.Packaging.DrawingsPart)()
+      drawing.WorksheetDrawing = New DocumentFormat.OpenXml.Drawing.Spreadsheet.WorksheetDrawing()
+      If withPicture Then drawing.AddImagePart(DocumentFormat.OpenXml.Packaging.ImagePartType.Png).FeedData(New MemoryStream(New Byte() {137, 80, 78, 71}))
+      Using writer As New StreamWriter(drawing.AddNewPart(Of DocumentFormat.OpenXml.Packaging.ExtendedChartPart)().GetStream())
+        writer.Write("<cx:chartSpace xmlns:cx=""http://schemas.microsoft.com/office/drawing/2014/chartex"" xmlns:a=""http://schemas.openxmlformats.org/drawingml/2006/main""><cx:chartData><cx:data id=""0""/></cx:chartData>" &
+          "<cx:chart><cx:title><cx:tx><cx:rich><a:p><a:r><a:t>成績</a:t></a:r></a:p></cx:rich></cx:tx></cx:title><cx:plotArea><cx:plotAreaRegion><cx:series layoutId=""funnel""/></cx:plotAreaRegion></cx:plotArea></cx:chart></cx:chartSpace>")
+      End Using
+    End Using
+  End Sub
+
+  <Fact>
+  Public Sub ChartExTaskFindsTheChartBehindAPicture()
+    Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier2_4_3))
+    Dim task = GetTask(course, "2-4-3")
+    SaveChartEx(course.GetAnswerFile(task.ProjectRow).FullName, False)
+    SaveBook(Path.Combine(course.Folder.FullName, "e2-4-3.xlsx"), "個人成績", Sub(s) s.Cell("A1").Value = "氏名")
+
+    Assert.True(Practise(task, "e2-4-3.xlsx", Sub(p) SaveChartEx(p, False)))
+    ' 画像の後ろのグラフも採点する
+    Assert.True(Practise(task, "e2-4-3.xlsx", Sub(p) SaveChartEx(p, True)))
+  End Sub
+
 End Class
