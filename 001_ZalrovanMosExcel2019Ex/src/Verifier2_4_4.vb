@@ -29,6 +29,9 @@ Public Class Verifier2_4_4
 
         ' シートのindexを取得
         Dim targetSheetIndex As Integer = Me.WorkDocument.GetSheetIndex(SheetName)
+        If (targetSheetIndex < 0) Then
+            Return False
+        End If
 
         ' グループ化の再表示、再表示ボタン
         Dim workSheetFormatProperties As DocumentFormat.OpenXml.Spreadsheet.SheetFormatProperties = _
@@ -56,6 +59,9 @@ Public Class Verifier2_4_4
             Me.WorkDocument.GetWorkSheet(targetSheetIndex).Elements(Of DocumentFormat.OpenXml.Spreadsheet.Columns).FirstOrDefault()
         Dim answerSheetColumns As DocumentFormat.OpenXml.Spreadsheet.Columns = _
             Me.AnswerDocument.GetWorkSheet(answerSheetIndex).Elements(Of DocumentFormat.OpenXml.Spreadsheet.Columns).FirstOrDefault()
+        If (workSheetColumns Is Nothing) Then
+            Return False
+        End If
 
         ' Column ranges are later compared by position, so both sheets must list the same col
         ' elements in the same order.
