@@ -55,8 +55,12 @@ Public Class Verifier3_1_2
             Return False
         End If
 
-        ' A missing category axis fails here, before Crosses is read from it below.
+        ' A missing category axis, or one without Crosses, fails here, before Crosses is read
+        ' from it below.
         If workChart.PlotArea.GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.CategoryAxis)() Is Nothing Then
+            Return False
+        End If
+        If workChart.PlotArea.GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.CategoryAxis)().GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.Crosses)() Is Nothing Then
             Return False
         End If
 
@@ -88,6 +92,8 @@ Public Class Verifier3_1_2
         ' Two charts without titles count as a match.
         If (workTitle Is Nothing AndAlso answerTitle Is Nothing) Then
             Return True
+        ElseIf (Me.IsExistEither(workTitle, answerTitle)) Then
+            Return False
         End If
 
         Dim workTexts As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Paragraph) = workTitle.Descendants(Of DocumentFormat.OpenXml.Drawing.Paragraph)()
