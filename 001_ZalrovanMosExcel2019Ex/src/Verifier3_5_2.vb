@@ -34,6 +34,7 @@ Public Class Verifier3_5_2
         ' range is not picked.
         Dim workTable As Table = Me.WorkDocument.GetTables(workSheetIndex).FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
         Dim answerTable As Table = Me.AnswerDocument.GetTables(answerSheetIndex).FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
+        If workTable Is Nothing Then Return False
         Dim workCols As IEnumerable(Of TableColumn) = workTable.TableColumns.Elements(Of TableColumn)
         Dim answerCols As IEnumerable(Of TableColumn) = answerTable.TableColumns.Elements(Of TableColumn)
         ' Columns are paired by position, so both tables need the same column count.
