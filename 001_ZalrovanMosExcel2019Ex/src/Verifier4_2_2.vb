@@ -83,6 +83,11 @@ Public Class Verifier4_2_2
 
         Dim workSel As Selection = workSheetView.GetFirstChild(Of Selection)
         Dim answSel As Selection = answSheetView.GetFirstChild(Of Selection)
+        ' A sheet view left at A1 has no selection element. Two missing selections match, and
+        ' one missing fails.
+        If workSel Is Nothing OrElse answSel Is Nothing Then
+            Return workSel Is Nothing AndAlso answSel Is Nothing
+        End If
         ' Compared as exact text, so the cursor must rest on the same cell as in the answer.
         If Not answSel.ActiveCell.Value.Equals(workSel.ActiveCell.Value) Then
             Return False

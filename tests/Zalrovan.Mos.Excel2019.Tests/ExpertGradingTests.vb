@@ -92,4 +92,23 @@ Public Class ExpertGradingTests
     Assert.True(Practise(task, "e2-4-3.xlsx", Sub(p) SaveChartEx(p, True)))
   End Sub
 
+  ''' <summary>アクティブセルが A1 の請求書のブック (Excel と同じく selection を書かない)</summary>
+  Private Shared Sub SaveInvoiceAtA1(path As String, macroName As String)
+    SaveInvoice(path, macroName)
+    Using book = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(path, True)
+      book.WorkbookPart.WorksheetParts.First().Worksheet.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Selection)().First().Remove()
+    End Using
+  End Sub
+
+  <Fact>
+  Public Sub MacroTaskComparesAnActiveCellLeftAtA1()
+    Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier4_2_2))
+    Dim task = GetTask(course, "4-2-2")
+    SaveInvoiceAtA1(course.GetAnswerFile(task.ProjectRow).FullName, Nothing)
+    SaveInvoiceAtA1(Path.Combine(course.Folder.FullName, "e4-2-2.xlsm"), Nothing)
+
+    Assert.True(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoiceAtA1(p, "データ消去")))
+    Assert.False(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoice(p, "データ消去")))
+  End Sub
+
 End Class
