@@ -115,10 +115,14 @@ Public Class Verifier1_5_2
 	Protected Overrides Function VerifyInner() As Boolean
 		Dim targetSheetIndex As Integer = WorkDocument.GetSheetIndex(TargetSheetName)
 		Dim answerSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
+		If targetSheetIndex = -1 Then
+			Return False
+		End If
 		Dim targetDrawingPart As DrawingsPart = WorkDocument.GetWorkSheetPart(targetSheetIndex).DrawingsPart
 		Dim answerDrawingPart As DrawingsPart = AnswerDocument.GetWorkSheetPart(answerSheetIndex).DrawingsPart
-		' A learner sheet without a drawing has no chart to compare.
-		If targetDrawingPart Is Nothing Then
+		' A learner sheet without a drawing, or whose drawing has no related part (only shapes),
+		' has no chart to compare.
+		If targetDrawingPart Is Nothing OrElse targetDrawingPart.Parts.FirstOrDefault() Is Nothing Then
 			Return False
 		End If
 
@@ -159,7 +163,7 @@ Public Class Verifier1_5_2
 			Dim answerCatScaling = answerCatScalingList(i)
 			' gapWidth is compared as raw attribute text, so "50" and "50.0" count as
 			' different.
-			If Not answerCatScaling.Attributes(GapWidth).Value.Equals(targetCatScaling.Attributes(GapWidth).Value) Then
+			If targetCatScaling.Attributes(GapWidth) Is Nothing OrElse Not answerCatScaling.Attributes(GapWidth).Value.Equals(targetCatScaling.Attributes(GapWidth).Value) Then
 				Return False
 			End If
 		Next
@@ -220,7 +224,9 @@ Public Class Verifier1_5_2
 		currentChartEx.XmlResolver = Nothing
 		' The part stream is parsed again on every call, so each lookup sees a fresh copy of
 		' the part.
-		currentChartEx.Load(openXmlPart.GetStream())
+		Using stream As IO.Stream = openXmlPart.GetStream()
+			currentChartEx.Load(stream)
+		End Using
 		Dim paragraphs = New List(Of T)
 		Dim paragraphNodeList As XmlNodeList = currentChartEx.GetElementsByTagName(tagName)
 		' T must have a public constructor that takes one String. Open XML element types have
@@ -250,7 +256,9 @@ Public Class Verifier1_5_2
 
 		Dim currentChartEx As New XmlDocument()
 		currentChartEx.XmlResolver = Nothing
-		currentChartEx.Load(openXmlPart.GetStream())
+		Using stream As IO.Stream = openXmlPart.GetStream()
+			currentChartEx.Load(stream)
+		End Using
 
 		Dim nodeList As XmlNodeList = currentChartEx.GetElementsByTagName(tagName)
 		Return nodeList
@@ -271,10 +279,11 @@ Public Class Verifier1_5_2
 			Select Case chartNode.Name
 				Case TagCxStrDim
 					' Dictionary.Add throws ArgumentException if the same child tag appears
-					' twice under this cx:data.
-					dictionary.Add(TagCxStrDim, chartNode.InnerText)
+					' twice under this cx:data. Only the formula (cx:f) is taken, not the cached
+					' values stored after it.
+					dictionary.Add(TagCxStrDim, chartNode.Item(TagCxFormula).InnerText)
 				Case TagCxNumDim
-					dictionary.Add(TagCxNumDim, chartNode.InnerText)
+					dictionary.Add(TagCxNumDim, chartNode.Item(TagCxFormula).InnerText)
 			End Select
 		Next
 
@@ -322,16 +331,17 @@ Public Class Verifier1_5_2
 		Dim answerSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
 
 		For Each keyValue As KeyValuePair(Of String, String) In workDictionary
-			' SortedDictionary.Item throws KeyNotFoundException when the answer chart lacks a
-			' key that the learner's chart has.
-			Dim answerValue As String = answerDictionary.Item(keyValue.Key)
+			' A key that the learner's chart has and the answer chart lacks leaves answerValue
+			' empty, so the check fails.
+			Dim answerValue As String = Nothing
+			answerDictionary.TryGetValue(keyValue.Key, answerValue)
 			If String.IsNullOrEmpty(answerValue) Then
 				Return False
 			End If
 			Dim targetRangeName = WorkDocument.GetDefinedNames(targetSheetIndex).FirstOrDefault(Function(d) d.Name.Value.Equals(keyValue.Value))
 			Dim answerRangeName = AnswerDocument.GetDefinedNames(answerSheetIndex).FirstOrDefault(Function(d) d.Name.Value.Equals(answerValue))
 
-			If Not answerRangeName.Text.Equals(targetRangeName.Text) Then
+			If targetRangeName Is Nothing OrElse Not answerRangeName.Text.Equals(targetRangeName.Text) Then
 				Return False
 			End If
 		Next

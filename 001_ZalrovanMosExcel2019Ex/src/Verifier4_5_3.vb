@@ -40,6 +40,9 @@ Public Class Verifier4_5_3
     Protected Overrides Function VerifyInner() As Boolean
         Dim workIndex As Integer = WorkDocument.GetSheetIndex(Verifier4_5_3.TargetSheetName)
         Dim answerIndex As Integer = AnswerDocument.GetSheetIndex(Verifier4_5_3.TargetSheetName)
+        If workIndex < 0 Then
+            Return False
+        End If
         'ワークブック内の図形の判定
 
 
@@ -48,8 +51,9 @@ Public Class Verifier4_5_3
         Dim answerDrawPart As DrawingsPart = AnswerDocument.GetWorkSheetPart(answerIndex).DrawingsPart
 
 
-        ' The learner's sheet must have a drawing part; otherwise the task fails.
-        If workDrawPart Is Nothing Then
+        ' The learner's sheet must have a drawing part with a related part; otherwise (no drawing,
+        ' or only shapes) the task fails.
+        If workDrawPart Is Nothing OrElse workDrawPart.Parts.FirstOrDefault Is Nothing Then
             Return False
         End If
 
@@ -141,7 +145,9 @@ Public Class Verifier4_5_3
 
         'xmlDocumentの作成
         Dim chartExXmlDocument As New XmlDocument()
-        chartExXmlDocument.Load(openXmlPart.GetStream())
+        Using stream As IO.Stream = openXmlPart.GetStream()
+            chartExXmlDocument.Load(stream)
+        End Using
 
         '結果用の入れ物
         Dim resultValue As New List(Of T)
@@ -169,7 +175,9 @@ Public Class Verifier4_5_3
 
         'xmlDocumentの作成
         Dim chartExXmlDocument As New XmlDocument()
-        chartExXmlDocument.Load(openXmlPart.GetStream())
+        Using stream As IO.Stream = openXmlPart.GetStream()
+            chartExXmlDocument.Load(stream)
+        End Using
 
         Dim nodeList As XmlNodeList = chartExXmlDocument.GetElementsByTagName(tagName)
 
@@ -179,8 +187,9 @@ Public Class Verifier4_5_3
 
 
     ''' <summary>
-    ''' Collects the text of cx:strDim and cx:numDim under the first cx:data, plus cx:f under the
-    ''' first cx:txData, keyed by tag name. Dictionary.Add throws if the same tag occurs twice.
+    ''' Collects the formula (cx:f) of cx:strDim and cx:numDim under the first cx:data, plus cx:f
+    ''' under the first cx:txData, keyed by tag name. Dictionary.Add throws if the same tag occurs
+    ''' twice.
     ''' </summary>
     Private Function GetDefinedNameDictionary(ChartEx As OpenXmlPart) As SortedDictionary(Of String, String)
         Dim definedNameDictionary As New SortedDictionary(Of String, String)
@@ -193,11 +202,11 @@ Public Class Verifier4_5_3
         For Each node As XmlNode In strDimCollection
             Select Case node.Name
                 Case Verifier4_5_3.TagCxStrDim
-                    ' InnerText joins the text of every descendant, including any cached points
-                    ' stored under the dimension.
-                    definedNameDictionary.Add(Verifier4_5_3.TagCxStrDim, node.InnerText)
+                    ' Only the formula is taken, not the cached points stored after it under the
+                    ' dimension.
+                    definedNameDictionary.Add(Verifier4_5_3.TagCxStrDim, node.Item(Verifier4_5_3.TagCxFormula).InnerText)
                 Case Verifier4_5_3.TagCxNumDim
-                    definedNameDictionary.Add(Verifier4_5_3.TagCxNumDim, node.InnerText)
+                    definedNameDictionary.Add(Verifier4_5_3.TagCxNumDim, node.Item(Verifier4_5_3.TagCxFormula).InnerText)
             End Select
         Next
         'タグcx:chartexのデータを取得
@@ -246,9 +255,10 @@ Public Class Verifier4_5_3
         Dim answerIndex As Integer = Me.AnswerDocument.GetSheetIndex(Verifier4_5_3.TargetSheetName)
         'strDimに設定された値を取得し、数式のセル情報取得
         For Each workKeyValue As KeyValuePair(Of String, String) In workDictionary
-            ' The indexer throws KeyNotFoundException when the answer chart lacks a tag the
-            ' learner's chart has.
-            Dim answerValue = answerDictionary(workKeyValue.Key)
+            ' A tag that the learner's chart has and the answer chart lacks leaves answerValue
+            ' empty, so the check fails.
+            Dim answerValue As String = Nothing
+            answerDictionary.TryGetValue(workKeyValue.Key, answerValue)
             If String.IsNullOrEmpty(answerValue) Then
                 Return False
             End If
@@ -258,7 +268,7 @@ Public Class Verifier4_5_3
 
             '数式の値が一致するか調べる
 
-            If Not answerDefinedName.Text.Equals(workDefinedName.Text) Then
+            If workDefinedName Is Nothing OrElse Not answerDefinedName.Text.Equals(workDefinedName.Text) Then
                 Return False
             End If
 

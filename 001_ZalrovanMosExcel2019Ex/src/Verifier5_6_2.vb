@@ -31,11 +31,15 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
     Protected Overrides Function VerifyInner() As Boolean
         Dim workSheetIndex = WorkDocument.GetSheetIndex(TargetSheetName)
         Dim answerSheetIndex = AnswerDocument.GetSheetIndex(TargetSheetName)
+        If workSheetIndex < 0 Then
+            Return False
+        End If
 
         Dim workDrawingsPart = WorkDocument.GetWorkSheetPart(workSheetIndex).DrawingsPart
         Dim answerDrawingsPart = AnswerDocument.GetWorkSheetPart(answerSheetIndex).DrawingsPart
-        ' Without a drawings part the sheet has no chart, so the task fails.
-        If workDrawingsPart Is Nothing Then
+        ' Without a drawings part, or with one that has no related part (only shapes), the sheet
+        ' has no chart, so the task fails.
+        If workDrawingsPart Is Nothing OrElse workDrawingsPart.Parts.FirstOrDefault() Is Nothing Then
             Return False
         End If
 
@@ -113,7 +117,9 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
         Dim x As New System.Xml.XmlDocument()
         ' With no resolver, loading fetches no external DTDs or entities.
         x.XmlResolver = Nothing
-        x.Load(openXmlPart.GetStream())
+        Using stream As IO.Stream = openXmlPart.GetStream()
+            x.Load(stream)
+        End Using
         Dim list As New List(Of T)
         Dim xmlNodeList = x.GetElementsByTagName(tagName)
 
@@ -141,7 +147,9 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
 
         Dim x As New System.Xml.XmlDocument()
         x.XmlResolver = Nothing
-        x.Load(openXmlPart.GetStream())
+        Using stream As IO.Stream = openXmlPart.GetStream()
+            x.Load(stream)
+        End Using
         Dim xmlNodeList = x.GetElementsByTagName(tagName)
 
         Return xmlNodeList
@@ -168,12 +176,11 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
         For Each Definednamenode As XmlNode In xmlNodeChildList
             Select Case Definednamenode.Name
                 Case TagCxStrDim
-                    ' InnerText joins all text beneath the element, so any cached values stored
-                    ' after the formula become part of the value.
-                    DefinedNameDictionary.Add(TagCxStrDim, Definednamenode.InnerText)
+                    ' Only the formula (cx:f) is taken, not the cached values stored after it.
+                    DefinedNameDictionary.Add(TagCxStrDim, Definednamenode.Item(TagCxFormula).InnerText)
 
                 Case TagCxNumDim
-                    DefinedNameDictionary.Add(TagCxNumDim, Definednamenode.InnerText)
+                    DefinedNameDictionary.Add(TagCxNumDim, Definednamenode.Item(TagCxFormula).InnerText)
             End Select
         Next
 
@@ -232,9 +239,10 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
 
         For Each pair In workDictionary
 
-            ' The answer must hold every key the work holds, or the indexer throws. Keys found
-            ' only in the answer are not checked.
-            Dim tagname = answerDictionary(pair.Key)
+            ' The answer must hold every key the work holds, or tagname stays empty and the check
+            ' fails. Keys found only in the answer are not checked.
+            Dim tagname As String = Nothing
+            answerDictionary.TryGetValue(pair.Key, tagname)
 
             If String.IsNullOrEmpty(tagname) Then
                 Return False
@@ -247,7 +255,7 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
 
             Dim answerDefinedName = AnswerDocument.GetDefinedNames(answerSheetIndex).FirstOrDefault(Function(d) d.Name.Value.Equals(tagname))
 
-            If Not answerDefinedName.Text.Equals(workDefinedName.Text) Then
+            If workDefinedName Is Nothing OrElse Not answerDefinedName.Text.Equals(workDefinedName.Text) Then
                 Return False
             End If
         Next

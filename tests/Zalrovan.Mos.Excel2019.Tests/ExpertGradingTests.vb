@@ -43,4 +43,31 @@ Public Class ExpertGradingTests
     Assert.False(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoice(p, "消去")))
   End Sub
 
+  ''' <summary>sheetName のシートに、名前 _xlchart.v1.0 (range を参照) のデータのグラフ (chartEx) を置いたブック。データには Excel と同じく値のキャッシュがある</summary>
+  Private Shared Sub SaveChartEx(path As String, sheetName As String, range As String)
+    SaveBook(path, sheetName, Sub(s) s.Workbook.NamedRanges.Add("_xlchart.v1.0", s.Range(range)))
+    Using document = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(path, True)
+      Dim drawings = document.WorkbookPart.WorksheetParts.First().AddNewPart(Of DocumentFormat.OpenXml.Packaging.DrawingsPart)()
+      drawings.WorksheetDrawing = New DocumentFormat.OpenXml.Drawing.Spreadsheet.WorksheetDrawing()
+      Using writer As New StreamWriter(drawings.AddNewPart(Of DocumentFormat.OpenXml.Packaging.ExtendedChartPart)().GetStream())
+        writer.Write("<cx:chartSpace xmlns:cx=""http://schemas.microsoft.com/office/drawing/2014/chartex"" xmlns:a=""http://schemas.openxmlformats.org/drawingml/2006/main""><cx:chartData><cx:data id=""0""><cx:numDim type=""val""><cx:f>_xlchart.v1.0</cx:f><cx:lvl ptCount=""1""><cx:pt idx=""0"">60</cx:pt></cx:lvl></cx:numDim></cx:data></cx:chartData>" &
+          "<cx:chart><cx:title><cx:tx><cx:rich><a:p><a:r><a:t>得点</a:t></a:r></a:p></cx:rich></cx:tx></cx:title><cx:plotArea><cx:plotAreaRegion><cx:series layoutId=""clusteredColumn""><cx:dataId val=""0""/></cx:series></cx:plotAreaRegion></cx:plotArea></cx:chart></cx:chartSpace>")
+      End Using
+    End Using
+  End Sub
+
+  <Theory>
+  <InlineData(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier1_5_2), "移動店舗売上")>
+  <InlineData(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier4_5_3), "アンケート")>
+  <InlineData(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier5_6_2), "筆記試験")>
+  Public Sub ChartExTaskLooksUpTheDataNameWithoutTheCachedValues(verifierType As Type, sheetName As String)
+    Dim course = MakeCourse(verifierType)
+    Dim task = GetTask(course, verifierType.Name.Substring(8).Replace("_"c, "-"c))
+    SaveChartEx(course.GetAnswerFile(task.ProjectRow).FullName, sheetName, "A1:A3")
+    SaveBook(Path.Combine(course.Folder.FullName, "e" & task.Name & ".xlsx"), sheetName, Sub(s) s.Cell("A1").Value = 60)
+
+    Assert.True(Practise(task, "e" & task.Name & ".xlsx", Sub(p) SaveChartEx(p, sheetName, "A1:A3")))
+    Assert.False(Practise(task, "e" & task.Name & ".xlsx", Sub(p) SaveChartEx(p, sheetName, "A1:A4")))
+  End Sub
+
 End Class
