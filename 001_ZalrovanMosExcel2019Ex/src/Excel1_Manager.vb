@@ -12,12 +12,16 @@ Public Class Verifier1_5_1
 	Protected Overrides Function VerifyInner() As Boolean
 
 		Dim sheetIndex = WorkDocument.GetSheetIndex(SheetName)
+		If sheetIndex = -1 Then
+			Return False
+		End If
 		Dim targetSheetFormatPr As SheetFormatProperties = WorkDocument.GetWorkSheet(sheetIndex).Elements(Of SheetFormatProperties)().FirstOrDefault()
 
 		Dim answerIdex As Integer = AnswerDocument.GetSheetIndex(SheetName)
 		Dim answerSheetFormatPr As SheetFormatProperties = AnswerDocument.GetWorkSheet(answerIdex).Elements(Of SheetFormatProperties)().FirstOrDefault()
-		' Outline levels are stored on sheetFormatPr, so a learner sheet without it fails.
-		If targetSheetFormatPr Is Nothing Then
+		' Outline levels are stored on sheetFormatPr, so a learner sheet without it, or without
+		' either outline level, fails.
+		If targetSheetFormatPr Is Nothing OrElse targetSheetFormatPr.OutlineLevelColumn Is Nothing OrElse targetSheetFormatPr.OutlineLevelRow Is Nothing Then
 			Return False
 		End If
 
@@ -32,6 +36,9 @@ Public Class Verifier1_5_1
 
 		Dim targetColumns As Columns = WorkDocument.GetWorkSheet(sheetIndex).Elements(Of Columns)().FirstOrDefault()
 		Dim originColumns As Columns = AnswerDocument.GetWorkSheet(answerIdex).Elements(Of Columns)().FirstOrDefault()
+		If targetColumns Is Nothing Then
+			Return False
+		End If
 
 		' Column elements are paired by position, so the learner's column ranges must be split
 		' exactly as in the answer.
@@ -64,7 +71,7 @@ Public Class Verifier1_5_1
 				Return False
 			End If
 
-			If Not Me.IsSameVal_OpenXmlSimpleType(originCol.CustomWidth, targetCol.CustomWidth, Nothing) Then
+			If Not Me.IsSameVal_OpenXmlSimpleType(originCol.OutlineLevel, targetCol.OutlineLevel, Nothing) Then
 				Return False
 			End If
 		Next

@@ -12,6 +12,7 @@ Public Class Verifier5_3_1
     Protected Overrides Function VerifyInner() As Boolean
         '作業対象のシートインデックスを取得する
         Dim workSheetIndex As Integer = WorkDocument.GetSheetIndex(SheetName)
+        If workSheetIndex < 0 Then Return False
         Dim workSheetFormatProperties As DocumentFormat.OpenXml.Spreadsheet.SheetFormatProperties = WorkDocument.GetWorkSheet(workSheetIndex).Elements(Of DocumentFormat.OpenXml.Spreadsheet.SheetFormatProperties)().FirstOrDefault()
 
         '解答のシートインデックスを取得する
@@ -27,6 +28,7 @@ Public Class Verifier5_3_1
         '一致していない
         Dim workColumns As DocumentFormat.OpenXml.Spreadsheet.Columns = WorkDocument.GetWorkSheet(workSheetIndex).Elements(Of DocumentFormat.OpenXml.Spreadsheet.Columns)().FirstOrDefault()
         Dim answerColumns As DocumentFormat.OpenXml.Spreadsheet.Columns = AnswerDocument.GetWorkSheet(answerSheetIndex).Elements(Of DocumentFormat.OpenXml.Spreadsheet.Columns)().FirstOrDefault()
+        If workColumns Is Nothing Then Return False
         '双方の数が一致するか確認する
         Dim workColumnsEnumerable As IEnumerable(Of DocumentFormat.OpenXml.Spreadsheet.Column) = workColumns.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Column)()
         Dim answerColumnsEnumerable As IEnumerable(Of DocumentFormat.OpenXml.Spreadsheet.Column) = answerColumns.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Column)()
@@ -51,8 +53,8 @@ Public Class Verifier5_3_1
             ' Collapsedの値が一致しているか確認する
             isSame = IsSameVal_OpenXmlSimpleType(workColumn.Collapsed, answerColumn.Collapsed, Nothing)
             If isSame = False Then Return False
-            ' CustomWidthの値が一致しているか確認する
-            isSame = IsSameVal_OpenXmlSimpleType(workColumn.CustomWidth, answerColumn.CustomWidth, Nothing)
+            ' OutlineLevelの値が一致しているか確認する
+            isSame = IsSameVal_OpenXmlSimpleType(workColumn.OutlineLevel, answerColumn.OutlineLevel, Nothing)
             If isSame = False Then Return False
         Next
 

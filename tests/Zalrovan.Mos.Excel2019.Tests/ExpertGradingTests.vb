@@ -43,6 +43,36 @@ Public Class ExpertGradingTests
     Assert.False(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoice(p, "消去")))
   End Sub
 
+  ''' <summary>9月公演チケット集計 のシート (5 行目と B 列をグループ化) のブック。level は列のグループの深さ、before があればその名前のシートを前に置く</summary>
+  Private Shared Sub SaveTicketBook(path As String, level As Integer, before As String)
+    Using package As New ExcelPackage()
+      If before IsNot Nothing Then package.Workbook.Worksheets.Add(before)
+      Dim sheet = package.Workbook.Worksheets.Add("9月公演チケット集計")
+      sheet.Row(5).OutlineLevel = 1
+      sheet.Column(2).OutlineLevel = level
+      package.SaveAs(New FileInfo(path))
+    End Using
+    ' 行のグループの深さ (EPPlus は書かない) を Excel と同じくシートの書式に書く
+    Using document = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(path, True)
+      For Each part In document.WorkbookPart.WorksheetParts
+        part.Worksheet.GetFirstChild(Of DocumentFormat.OpenXml.Spreadsheet.SheetFormatProperties)().OutlineLevelRow = 1
+      Next
+    End Using
+  End Sub
+
+  <Fact>
+  Public Sub SubtotalTaskComparesTheSheetOfTheSameNameAndTheColumnOutlineLevel()
+    Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier5_3_1))
+    Dim task = GetTask(course, "5-3-1")
+    SaveTicketBook(course.GetAnswerFile(task.ProjectRow).FullName, 1, Nothing)
+    SaveTicketBook(Path.Combine(course.Folder.FullName, "e5-3-1.xlsx"), 0, Nothing)
+
+    ' シートの順序が解答と違っても、同じ名前の解答のシートと比べる
+    Assert.True(Practise(task, "e5-3-1.xlsx", Sub(p) SaveTicketBook(p, 1, "メモ")))
+    ' 同じ列でもグループの深さが違えば ×
+    Assert.False(Practise(task, "e5-3-1.xlsx", Sub(p) SaveTicketBook(p, 2, Nothing)))
+  End Sub
+
   ''' <summary>sheetName のシートに、名前 _xlchart.v1.0 (range を参照) のデータのグラフ (chartEx) を置いたブック。データには Excel と同じく値のキャッシュがある</summary>
   Private Shared Sub SaveChartEx(path As String, sheetName As String, range As String)
     SaveBook(path, sheetName, Sub(s) s.Workbook.NamedRanges.Add("_xlchart.v1.0", s.Range(range)))
