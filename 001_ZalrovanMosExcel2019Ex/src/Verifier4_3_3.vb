@@ -24,17 +24,18 @@ Public Class Verifier4_3_3
         Dim answIndex As Integer = Me.AnswerDocument.GetSheetIndex(TargetSheetName)
         Dim workWorkSheetPart As WorksheetPart = Me.WorkDocument.GetWorkSheetPart(workIndex)
         Dim answWorkSheetPart As WorksheetPart = Me.AnswerDocument.GetWorkSheetPart(answIndex)
-        ' A sheet with no drawing part has no picture, so the task is not done.
-        If workWorkSheetPart.DrawingsPart Is Nothing Then
+        ' A missing sheet, or a sheet with no drawing part, has no picture, so the task is not done.
+        If workWorkSheetPart Is Nothing OrElse workWorkSheetPart.DrawingsPart Is Nothing Then
             Return False
         End If
         If workWorkSheetPart.DrawingsPart.WorksheetDrawing Is Nothing Then
             Return False
         End If
 
-        ' Takes the node three levels below the drawing root. DirectCast throws if that node is
-        ' not a TwoCellAnchor, so the Nothing check below only covers an absent node.
-        Dim workTwoCellAnchor As TwoCellAnchor = DirectCast(workWorkSheetPart.DrawingsPart.WorksheetDrawing.FirstChild.FirstChild.FirstChild, TwoCellAnchor)
+        ' Takes the node three levels below the drawing root. On the learner's side TryCast gives
+        ' Nothing when that node is not a TwoCellAnchor (e.g. an ordinary picture), and the check
+        ' below fails the task.
+        Dim workTwoCellAnchor As TwoCellAnchor = TryCast(workWorkSheetPart.DrawingsPart.WorksheetDrawing.FirstChild.FirstChild.FirstChild, TwoCellAnchor)
         Dim answTwoCellAnchor As TwoCellAnchor = DirectCast(answWorkSheetPart.DrawingsPart.WorksheetDrawing.FirstChild.FirstChild.FirstChild, TwoCellAnchor)
         If workTwoCellAnchor Is Nothing Then
             Return False
@@ -69,7 +70,10 @@ Public Class Verifier4_3_3
             Return False
         End If
         ' CameraTool is the Office 2010 extension that holds the source range of a linked picture.
-        ' The two ranges must have the same text.
+        ' An ordinary picture has none. The two ranges must have the same text.
+        If workPicture.NonVisualPictureProperties.Descendants(Of DocumentFormat.OpenXml.Office2010.Drawing.CameraTool).FirstOrDefault Is Nothing Then
+            Return False
+        End If
         If Not workPicture.NonVisualPictureProperties.NonVisualPictureDrawingProperties.NonVisualPicturePropertiesExtensionList.GetFirstChild(Of NonVisualPicturePropertiesExtension).GetFirstChild(Of DocumentFormat.OpenXml.Office2010.Drawing.CameraTool).CellRange.ToString().Equals(answerPicture.NonVisualPictureProperties.NonVisualPictureDrawingProperties.NonVisualPicturePropertiesExtensionList.GetFirstChild(Of NonVisualPicturePropertiesExtension).GetFirstChild(Of DocumentFormat.OpenXml.Office2010.Drawing.CameraTool).CellRange.ToString()) Then
             Return False
         End If

@@ -33,7 +33,7 @@ Public Class Verifier4_4_4
         Dim answBarChart As DocumentFormat.OpenXml.Drawing.Charts.BarChart = Me.AnswerDocument.GetBarCharts(answIndex).FirstOrDefault
         ' 内部的に、Descendantsメソッドを使っており、Childrenではなくネストされたものすべて吐き出す
         ' が、FirstOrDefaultした時は、1番目に見つかるものを吐いてくれる（深さ優先走査の考え方）
-        If workBarChart.Descendants(Of DocumentFormat.OpenXml.Drawing.Charts.FormatCode).FirstOrDefault(Function(fc) ExpectedList.Contains(fc.Text)) Is Nothing Then
+        If workBarChart Is Nothing OrElse workBarChart.Descendants(Of DocumentFormat.OpenXml.Drawing.Charts.FormatCode).FirstOrDefault(Function(fc) ExpectedList.Contains(fc.Text)) Is Nothing Then
             Return False
         End If
 

@@ -47,10 +47,16 @@ Public Class Verifier4_4_5
         '20200527 df76f49 統合時インデックス崩れ回避
         Dim oldBarChart = WorkDocument.GetBarCharts(oldIndex).FirstOrDefault()
         Dim answerBarChart = AnswerDocument.GetBarCharts(answerIndex).FirstOrDefault()
+        If oldBarChart Is Nothing Then
+            Return False
+        End If
         ' Only the first DataLabels element directly under the bar chart is read, not the labels
         ' set on each series.
         Dim oldDataLabels As DataLabels = oldBarChart.Elements(Of DataLabels).FirstOrDefault()
         Dim answerDataLabels As DataLabels = answerBarChart.Elements(Of DataLabels).FirstOrDefault()
+        If oldDataLabels Is Nothing Then
+            Return False
+        End If
 
         ' Each of the six flags must agree with the answer; one differing flag fails the task.
         If Not IsSameBooleanTypeVal(Of DocumentFormat.OpenXml.Drawing.Charts.ShowLegendKey)(oldDataLabels.GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.ShowLegendKey)(), answerDataLabels.GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.ShowLegendKey)()) Then

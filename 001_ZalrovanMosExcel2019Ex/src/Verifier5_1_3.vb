@@ -50,8 +50,10 @@ Public Class Verifier5_1_3
         ' Labels set at this level are compared; per-series label settings are not read.
         Dim workDoughnutChart2 As DocumentFormat.OpenXml.Drawing.Charts.DoughnutChart = WorkDocument.GetDoughnutCharts(workSheetIndex).FirstOrDefault()
         Dim answerDoughnutChart2 As DocumentFormat.OpenXml.Drawing.Charts.DoughnutChart = AnswerDocument.GetDoughnutCharts(answerSheetIndex).FirstOrDefault()
+        If workDoughnutChart2 Is Nothing Then Return False
         Dim workDataLabels As DataLabels = workDoughnutChart2.Elements(Of DataLabels)().FirstOrDefault()
         Dim answerDataLabels As DataLabels = answerDoughnutChart2.Elements(Of DataLabels)().FirstOrDefault()
+        If workDataLabels Is Nothing Then Return False
 
         '凡例キーの表示有無が一致している
         isSame = IsSameBooleanTypeVal(workDataLabels.GetFirstChild(Of ShowLegendKey)(), answerDataLabels.GetFirstChild(Of ShowLegendKey)())

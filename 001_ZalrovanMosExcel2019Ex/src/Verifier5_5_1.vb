@@ -48,7 +48,11 @@ Public Class Verifier5_5_1
         If catAxis Is Nothing Then
             Return False
         End If
-        ' Only the crossing setting of the first category axis is compared.
+        ' Only the crossing setting of the first category axis is compared. An axis that crosses at
+        ' a value (crossesAt) has no crosses element, so it fails.
+        If catAxis.GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.Crosses)() Is Nothing Then
+            Return False
+        End If
         Dim crosses As String = catAxis.GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.Crosses)().Val
         Dim crosses_Answer As String = chart_asnwerSheet.PlotArea.GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.CategoryAxis)().GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.Crosses)().Val
         ' Calling Equals on the answer value makes a missing work value compare as False
