@@ -100,4 +100,23 @@ Public Class ExpertGradingTests
     Assert.False(Practise(task, "e" & task.Name & ".xlsx", Sub(p) SaveChartEx(p, sheetName, "A1:A4")))
   End Sub
 
+  ''' <summary>E4:E18 に、行番号を {0} に入れた数式を書く</summary>
+  Private Shared Sub FillPassFail(sheet As ClosedXML.Excel.IXLWorksheet, formula As String)
+    For row = 4 To 18
+      sheet.Cell(row, 5).FormulaA1 = String.Format(formula, row)
+    Next
+  End Sub
+
+  <Fact>
+  Public Sub PassFailTaskAcceptsTheListedFormulaOnEveryRow()
+    Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier5_6_4))
+    Dim task = GetTask(course, "5-6-4")
+    ' 解答は OR の条件の順序が違う、同じ意味の数式
+    SaveBook(course.GetAnswerFile(task.ProjectRow).FullName, "合否判定", Sub(s) FillPassFail(s, "IF(AND(B{0}>=240,OR(D{0}=""A"",C{0}=""A"")),""合格"",""不合格"")"))
+    SaveBook(Path.Combine(course.Folder.FullName, "e5-6-4.xlsx"), "合否判定", Sub(s) s.Cell("B4").Value = 250)
+
+    Assert.True(Practise(task, "e5-6-4.xlsx", Sub(p) SaveBook(p, "合否判定", Sub(s) FillPassFail(s, "IF(AND(B{0}>=240,OR(C{0}=""A"",D{0}=""A"")),""合格"",""不合格"")"))))
+    Assert.False(Practise(task, "e5-6-4.xlsx", Sub(p) SaveBook(p, "合否判定", Sub(s) FillPassFail(s, "IF(B{0}>=240,""合格"",""不合格"")"))))
+  End Sub
+
 End Class
