@@ -66,30 +66,74 @@ Public Class ExpertGradingTests
     Assert.False(Practise(task, "e2-3-3.xlsx", Sub(p) SaveValidation(p, "1 から 5 を入力")))
   End Sub
 
-  ''' <summary>個人成績シートに拡張グラフ (cx) を置いたブック。withPicture なら描画の最初の部品を画像にする</summary>
-  Private Shared Sub SaveChartEx(path As String, withPicture As Boolean)
-    SaveBook(path, "個人成績", Sub(s) s.Cell("A1").Value = "氏名")
-    Using book = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(path, True)
-      Dim drawing = book.WorkbookPart.WorksheetParts.First().AddNewPart(Of DocumentFormat.OpenXml.Packaging.DrawingsPart)()
-      drawing.WorksheetDrawing = New DocumentFormat.OpenXml.Drawing.Spreadsheet.WorksheetDrawing()
-      If withPicture Then drawing.AddImagePart(DocumentFormat.OpenXml.Packaging.ImagePartType.Png).FeedData(New MemoryStream(New Byte() {137, 80, 78, 71}))
-      Using writer As New StreamWriter(drawing.AddNewPart(Of DocumentFormat.OpenXml.Packaging.ExtendedChartPart)().GetStream())
-        writer.Write("<cx:chartSpace xmlns:cx=""http://schemas.microsoft.com/office/drawing/2014/chartex"" xmlns:a=""http://schemas.openxmlformats.org/drawingml/2006/main""><cx:chartData><cx:data id=""0""/></cx:chartData>" &
-          "<cx:chart><cx:title><cx:tx><cx:rich><a:p><a:r><a:t>成績</a:t></a:r></a:p></cx:rich></cx:tx></cx:title><cx:plotArea><cx:plotAreaRegion><cx:series layoutId=""funnel""/></cx:plotAreaRegion></cx:plotArea></cx:chart></cx:chartSpace>")
+  ''' <summary>9月公演チケット集計 のシート (5 行目と B 列をグループ化) のブック。level は列のグループの深さ、before があればその名前のシートを前に置く</summary>
+  Private Shared Sub SaveTicketBook(path As String, level As Integer, before As String)
+    Using package As New ExcelPackage()
+      If before IsNot Nothing Then package.Workbook.Worksheets.Add(before)
+      Dim sheet = package.Workbook.Worksheets.Add("9月公演チケット集計")
+      sheet.Row(5).OutlineLevel = 1
+      sheet.Column(2).OutlineLevel = level
+      package.SaveAs(New FileInfo(path))
+    End Using
+    ' 行のグループの深さ (EPPlus は書かない) を Excel と同じくシートの書式に書く
+    Using document = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(path, True)
+      For Each part In document.WorkbookPart.WorksheetParts
+        part.Worksheet.GetFirstChild(Of DocumentFormat.OpenXml.Spreadsheet.SheetFormatProperties)().OutlineLevelRow = 1
+      Next
+    End Using
+  End Sub
+
+  <Fact>
+  Public Sub SubtotalTaskComparesTheSheetOfTheSameNameAndTheColumnOutlineLevel()
+    Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier5_3_1))
+    Dim task = GetTask(course, "5-3-1")
+    SaveTicketBook(course.GetAnswerFile(task.ProjectRow).FullName, 1, Nothing)
+    SaveTicketBook(Path.Combine(course.Folder.FullName, "e5-3-1.xlsx"), 0, Nothing)
+
+    ' シートの順序が解答と違っても、同じ名前の解答のシートと比べる
+    Assert.True(Practise(task, "e5-3-1.xlsx", Sub(p) SaveTicketBook(p, 1, "メモ")))
+    ' 同じ列でもグループの深さが違えば ×
+    Assert.False(Practise(task, "e5-3-1.xlsx", Sub(p) SaveTicketBook(p, 2, Nothing)))
+  End Sub
+
+  ''' <summary>sheetName のシートに、名前 _xlchart.v1.0 (range を参照) のデータのグラフ (chartEx) を置いたブック。データには Excel と同じく値のキャッシュがある。withPicture なら描画の最初の部品を画像にする</summary>
+  Private Shared Sub SaveChartEx(path As String, sheetName As String, range As String, Optional withPicture As Boolean = False)
+    SaveBook(path, sheetName, Sub(s) s.Workbook.NamedRanges.Add("_xlchart.v1.0", s.Range(range)))
+    Using document = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(path, True)
+      Dim drawings = document.WorkbookPart.WorksheetParts.First().AddNewPart(Of DocumentFormat.OpenXml.Packaging.DrawingsPart)()
+      drawings.WorksheetDrawing = New DocumentFormat.OpenXml.Drawing.Spreadsheet.WorksheetDrawing()
+      If withPicture Then drawings.AddImagePart(DocumentFormat.OpenXml.Packaging.ImagePartType.Png).FeedData(New MemoryStream(New Byte() {137, 80, 78, 71}))
+      Using writer As New StreamWriter(drawings.AddNewPart(Of DocumentFormat.OpenXml.Packaging.ExtendedChartPart)().GetStream())
+        writer.Write("<cx:chartSpace xmlns:cx=""http://schemas.microsoft.com/office/drawing/2014/chartex"" xmlns:a=""http://schemas.openxmlformats.org/drawingml/2006/main""><cx:chartData><cx:data id=""0""><cx:numDim type=""val""><cx:f>_xlchart.v1.0</cx:f><cx:lvl ptCount=""1""><cx:pt idx=""0"">60</cx:pt></cx:lvl></cx:numDim></cx:data></cx:chartData>" &
+          "<cx:chart><cx:title><cx:tx><cx:rich><a:p><a:r><a:t>得点</a:t></a:r></a:p></cx:rich></cx:tx></cx:title><cx:plotArea><cx:plotAreaRegion><cx:series layoutId=""clusteredColumn""><cx:dataId val=""0""/></cx:series></cx:plotAreaRegion></cx:plotArea></cx:chart></cx:chartSpace>")
       End Using
     End Using
+  End Sub
+
+  <Theory>
+  <InlineData(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier2_4_3), "個人成績")>
+  <InlineData(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier1_5_2), "移動店舗売上")>
+  <InlineData(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier4_5_3), "アンケート")>
+  <InlineData(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier5_6_2), "筆記試験")>
+  Public Sub ChartExTaskLooksUpTheDataNameWithoutTheCachedValues(verifierType As Type, sheetName As String)
+    Dim course = MakeCourse(verifierType)
+    Dim task = GetTask(course, verifierType.Name.Substring(8).Replace("_"c, "-"c))
+    SaveChartEx(course.GetAnswerFile(task.ProjectRow).FullName, sheetName, "A1:A3")
+    SaveBook(Path.Combine(course.Folder.FullName, "e" & task.Name & ".xlsx"), sheetName, Sub(s) s.Cell("A1").Value = 60)
+
+    Assert.True(Practise(task, "e" & task.Name & ".xlsx", Sub(p) SaveChartEx(p, sheetName, "A1:A3")))
+    Assert.False(Practise(task, "e" & task.Name & ".xlsx", Sub(p) SaveChartEx(p, sheetName, "A1:A4")))
   End Sub
 
   <Fact>
   Public Sub ChartExTaskFindsTheChartBehindAPicture()
     Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier2_4_3))
     Dim task = GetTask(course, "2-4-3")
-    SaveChartEx(course.GetAnswerFile(task.ProjectRow).FullName, False)
-    SaveBook(Path.Combine(course.Folder.FullName, "e2-4-3.xlsx"), "個人成績", Sub(s) s.Cell("A1").Value = "氏名")
+    SaveChartEx(course.GetAnswerFile(task.ProjectRow).FullName, "個人成績", "A1:A3")
+    SaveBook(Path.Combine(course.Folder.FullName, "e2-4-3.xlsx"), "個人成績", Sub(s) s.Cell("A1").Value = 60)
 
-    Assert.True(Practise(task, "e2-4-3.xlsx", Sub(p) SaveChartEx(p, False)))
     ' 画像の後ろのグラフも採点する
-    Assert.True(Practise(task, "e2-4-3.xlsx", Sub(p) SaveChartEx(p, True)))
+    Assert.True(Practise(task, "e2-4-3.xlsx", Sub(p) SaveChartEx(p, "個人成績", "A1:A3", True)))
   End Sub
 
   ''' <summary>アクティブセルが A1 の請求書のブック (Excel と同じく selection を書かない)</summary>
@@ -109,6 +153,25 @@ Public Class ExpertGradingTests
 
     Assert.True(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoiceAtA1(p, "データ消去")))
     Assert.False(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoice(p, "データ消去")))
+  End Sub
+
+  ''' <summary>E4:E18 に、行番号を {0} に入れた数式を書く</summary>
+  Private Shared Sub FillPassFail(sheet As ClosedXML.Excel.IXLWorksheet, formula As String)
+    For row = 4 To 18
+      sheet.Cell(row, 5).FormulaA1 = String.Format(formula, row)
+    Next
+  End Sub
+
+  <Fact>
+  Public Sub PassFailTaskAcceptsTheListedFormulaOnEveryRow()
+    Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier5_6_4))
+    Dim task = GetTask(course, "5-6-4")
+    ' 解答は OR の条件の順序が違う、同じ意味の数式
+    SaveBook(course.GetAnswerFile(task.ProjectRow).FullName, "合否判定", Sub(s) FillPassFail(s, "IF(AND(B{0}>=240,OR(D{0}=""A"",C{0}=""A"")),""合格"",""不合格"")"))
+    SaveBook(Path.Combine(course.Folder.FullName, "e5-6-4.xlsx"), "合否判定", Sub(s) s.Cell("B4").Value = 250)
+
+    Assert.True(Practise(task, "e5-6-4.xlsx", Sub(p) SaveBook(p, "合否判定", Sub(s) FillPassFail(s, "IF(AND(B{0}>=240,OR(C{0}=""A"",D{0}=""A"")),""合格"",""不合格"")"))))
+    Assert.False(Practise(task, "e5-6-4.xlsx", Sub(p) SaveBook(p, "合否判定", Sub(s) FillPassFail(s, "IF(B{0}>=240,""合格"",""不合格"")"))))
   End Sub
 
 End Class
