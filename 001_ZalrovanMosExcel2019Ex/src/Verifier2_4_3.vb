@@ -221,10 +221,10 @@ Public Class Verifier2_4_3
 		For Each item As Xml.XmlNode In nodelistStrDim
 			Select Case item.Name
 				Case TagCxStrDim
-					' InnerText joins the text of all descendants, not only the direct text.
-					dic.Add(TagCxStrDim, item.InnerText)
+					' Only the formula (cx:f) is taken, not the cached values stored after it.
+					dic.Add(TagCxStrDim, item.Item(TagCxFormula).InnerText)
 				Case TagCxNumDim
-					dic.Add(TagCxNumDim, item.InnerText)
+					dic.Add(TagCxNumDim, item.Item(TagCxFormula).InnerText)
 			End Select
 		Next
 

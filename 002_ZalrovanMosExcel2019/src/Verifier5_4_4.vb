@@ -203,9 +203,10 @@ Public Class Verifier5_4_4
 
             Select Case nodeName
                 Case TagCxStrDim
-                    result.Add(TagCxStrDim, node.InnerText)
+                    ' Only the formula (cx:f) is taken, not the cached values stored after it.
+                    result.Add(TagCxStrDim, node.Item(TagCxFormula).InnerText)
                 Case TagCxNumDim
-                    result.Add(TagCxNumDim, node.InnerText)
+                    result.Add(TagCxNumDim, node.Item(TagCxFormula).InnerText)
                 Case Else
             End Select
         Next

@@ -101,7 +101,9 @@ Public Class ExpertGradingTests
     SaveBook(path, sheetName, Sub(s) s.Workbook.NamedRanges.Add("_xlchart.v1.0", s.Range(range)))
     Using document = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(path, True)
       Dim drawings = document.WorkbookPart.WorksheetParts.First().AddNewPart(Of DocumentFormat.OpenXml.Packaging.DrawingsPart)()
-      drawings.WorksheetDrawing = New DocumentFormat.OpenXml.Drawing.Spreadsheet.WorksheetDrawing()
+      ' グラフの位置は C9 から
+      drawings.WorksheetDrawing = New DocumentFormat.OpenXml.Drawing.Spreadsheet.WorksheetDrawing(New DocumentFormat.OpenXml.Drawing.Spreadsheet.TwoCellAnchor(
+        New DocumentFormat.OpenXml.Drawing.Spreadsheet.FromMarker(New DocumentFormat.OpenXml.Drawing.Spreadsheet.ColumnId("2"), New DocumentFormat.OpenXml.Drawing.Spreadsheet.ColumnOffset("0"), New DocumentFormat.OpenXml.Drawing.Spreadsheet.RowId("8"), New DocumentFormat.OpenXml.Drawing.Spreadsheet.RowOffset("0"))))
       If withPicture Then drawings.AddImagePart(DocumentFormat.OpenXml.Packaging.ImagePartType.Png).FeedData(New MemoryStream(New Byte() {137, 80, 78, 71}))
       Using writer As New StreamWriter(drawings.AddNewPart(Of DocumentFormat.OpenXml.Packaging.ExtendedChartPart)().GetStream())
         writer.Write("<cx:chartSpace xmlns:cx=""http://schemas.microsoft.com/office/drawing/2014/chartex"" xmlns:a=""http://schemas.openxmlformats.org/drawingml/2006/main""><cx:chartData><cx:data id=""0""><cx:numDim type=""val""><cx:f>_xlchart.v1.0</cx:f><cx:lvl ptCount=""1""><cx:pt idx=""0"">60</cx:pt></cx:lvl></cx:numDim></cx:data></cx:chartData>" &
@@ -115,6 +117,7 @@ Public Class ExpertGradingTests
   <InlineData(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier1_5_2), "移動店舗売上")>
   <InlineData(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier4_5_3), "アンケート")>
   <InlineData(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier5_6_2), "筆記試験")>
+  <InlineData(GetType(Global.Zalrovan.Mos.Excel2019.Verifier5_4_4), "返品理由")>
   Public Sub ChartExTaskLooksUpTheDataNameWithoutTheCachedValues(verifierType As Type, sheetName As String)
     Dim course = MakeCourse(verifierType)
     Dim task = GetTask(course, verifierType.Name.Substring(8).Replace("_"c, "-"c))
