@@ -31,6 +31,14 @@ Public Class ExpertGradingTests
     End Using
   End Sub
 
+  ''' <summary>アクティブセルが A1 の請求書のブック (Excel と同じく selection を書かない)</summary>
+  Private Shared Sub SaveInvoiceAtA1(path As String, macroName As String)
+    SaveInvoice(path, macroName)
+    Using book = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(path, True)
+      book.WorkbookPart.WorksheetParts.First().Worksheet.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Selection)().First().Remove()
+    End Using
+  End Sub
+
   <Fact>
   Public Sub MacroTaskReadsTheMacroNamesOfTheSavedXlsmThroughExcel()
     Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier4_2_2))
@@ -41,6 +49,11 @@ Public Class ExpertGradingTests
     Assert.True(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoice(p, "データ消去")))
     Assert.Contains("データ消去", Excel16Manager.Instance.LastStatus.WorkBookMacroNames)
     Assert.False(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoice(p, "消去")))
+
+    ' アクティブセルが A1 のままなら、解答と受験者のどちらにも selection が無い
+    SaveInvoiceAtA1(course.GetAnswerFile(task.ProjectRow).FullName, Nothing)
+    Assert.True(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoiceAtA1(p, "データ消去")))
+    Assert.False(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoice(p, "データ消去")))
   End Sub
 
   ''' <summary>アンケートデータシートの F1:J1048576 に 1 から 5 の整数の入力規則を置いたブック。errorMessage が Nothing ならエラーメッセージを書かない</summary>
@@ -137,25 +150,6 @@ Public Class ExpertGradingTests
 
     ' 画像の後ろのグラフも採点する
     Assert.True(Practise(task, "e2-4-3.xlsx", Sub(p) SaveChartEx(p, "個人成績", "A1:A3", True)))
-  End Sub
-
-  ''' <summary>アクティブセルが A1 の請求書のブック (Excel と同じく selection を書かない)</summary>
-  Private Shared Sub SaveInvoiceAtA1(path As String, macroName As String)
-    SaveInvoice(path, macroName)
-    Using book = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(path, True)
-      book.WorkbookPart.WorksheetParts.First().Worksheet.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Selection)().First().Remove()
-    End Using
-  End Sub
-
-  <Fact>
-  Public Sub MacroTaskComparesAnActiveCellLeftAtA1()
-    Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier4_2_2))
-    Dim task = GetTask(course, "4-2-2")
-    SaveInvoiceAtA1(course.GetAnswerFile(task.ProjectRow).FullName, Nothing)
-    SaveInvoiceAtA1(Path.Combine(course.Folder.FullName, "e4-2-2.xlsm"), Nothing)
-
-    Assert.True(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoiceAtA1(p, "データ消去")))
-    Assert.False(Practise(task, "e4-2-2.xlsm", Sub(p) SaveInvoice(p, "データ消去")))
   End Sub
 
   ''' <summary>E4:E18 に、行番号を {0} に入れた数式を書く</summary>
