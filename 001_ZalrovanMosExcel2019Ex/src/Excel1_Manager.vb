@@ -127,16 +127,15 @@ Public Class Verifier1_5_2
 		End If
 		Dim targetDrawingPart As DrawingsPart = WorkDocument.GetWorkSheetPart(targetSheetIndex).DrawingsPart
 		Dim answerDrawingPart As DrawingsPart = AnswerDocument.GetWorkSheetPart(answerSheetIndex).DrawingsPart
-		' A learner sheet without a drawing, or whose drawing has no related part (only shapes),
-		' has no chart to compare.
-		If targetDrawingPart Is Nothing OrElse targetDrawingPart.Parts.FirstOrDefault() Is Nothing Then
+		' A learner sheet without a drawing, or whose drawing has no chartEx part (only shapes or
+		' pictures), has no chart to compare.
+		If targetDrawingPart Is Nothing OrElse targetDrawingPart.ExtendedChartParts.FirstOrDefault() Is Nothing Then
 			Return False
 		End If
 
-		' Only the first part related to the drawing is read, and it is treated as the chartEx
-		' part.
-		Dim targetChartEx = targetDrawingPart.Parts.FirstOrDefault().OpenXmlPart
-		Dim answerChartEx = answerDrawingPart.Parts.FirstOrDefault().OpenXmlPart
+		' Only the first chartEx part related to the drawing is read.
+		Dim targetChartEx = targetDrawingPart.ExtendedChartParts.FirstOrDefault()
+		Dim answerChartEx = answerDrawingPart.ExtendedChartParts.FirstOrDefault()
 		' GetElementsByTagName matches the qualified name, so the prefix in the part must be
 		' exactly "cx".
 		Dim targetSeriesList As XmlNodeList = GetXmlNodeListByTagName(targetChartEx, TagCxSeries)

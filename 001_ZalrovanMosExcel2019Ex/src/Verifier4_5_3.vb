@@ -51,15 +51,15 @@ Public Class Verifier4_5_3
         Dim answerDrawPart As DrawingsPart = AnswerDocument.GetWorkSheetPart(answerIndex).DrawingsPart
 
 
-        ' The learner's sheet must have a drawing part with a related part; otherwise (no drawing,
-        ' or only shapes) the task fails.
-        If workDrawPart Is Nothing OrElse workDrawPart.Parts.FirstOrDefault Is Nothing Then
+        ' The learner's sheet must have a drawing part with a chartEx part; otherwise (no drawing,
+        ' or only shapes or pictures) the task fails.
+        If workDrawPart Is Nothing OrElse workDrawPart.ExtendedChartParts.FirstOrDefault Is Nothing Then
             Return False
         End If
 
-        ' Only the first part related to the drawing is examined as the chart.
-        Dim workChartPart As OpenXmlPart = workDrawPart.Parts.FirstOrDefault.OpenXmlPart
-        Dim answerChartPart As OpenXmlPart = answerDrawPart.Parts.FirstOrDefault.OpenXmlPart
+        ' Only the first chartEx part related to the drawing is examined as the chart.
+        Dim workChartPart As OpenXmlPart = workDrawPart.ExtendedChartParts.FirstOrDefault
+        Dim answerChartPart As OpenXmlPart = answerDrawPart.ExtendedChartParts.FirstOrDefault
 
         'seriesタグ以下の比較
         Dim workSeriesNodeList As XmlNodeList = GetXmlNodeListByTagName(workChartPart, Verifier4_5_3.TagCxSeries)

@@ -37,15 +37,15 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
 
         Dim workDrawingsPart = WorkDocument.GetWorkSheetPart(workSheetIndex).DrawingsPart
         Dim answerDrawingsPart = AnswerDocument.GetWorkSheetPart(answerSheetIndex).DrawingsPart
-        ' Without a drawings part, or with one that has no related part (only shapes), the sheet
-        ' has no chart, so the task fails.
-        If workDrawingsPart Is Nothing OrElse workDrawingsPart.Parts.FirstOrDefault() Is Nothing Then
+        ' Without a drawings part, or with one that has no chartEx part (only shapes or pictures),
+        ' the sheet has no chart, so the task fails.
+        If workDrawingsPart Is Nothing OrElse workDrawingsPart.ExtendedChartParts.FirstOrDefault() Is Nothing Then
             Return False
         End If
 
         'グラフが図のセット・系列を追加したグラフの押し込み以外で追加された
-        Dim workChartEx = workDrawingsPart.Parts.FirstOrDefault().OpenXmlPart
-        Dim answerChartEx = answerDrawingsPart.Parts.FirstOrDefault().OpenXmlPart
+        Dim workChartEx = workDrawingsPart.ExtendedChartParts.FirstOrDefault()
+        Dim answerChartEx = answerDrawingsPart.ExtendedChartParts.FirstOrDefault()
 
         ' XmlDocument.GetElementsByTagName matches the qualified name, so these lookups find
         ' elements only when the file uses the cx and a prefixes literally.

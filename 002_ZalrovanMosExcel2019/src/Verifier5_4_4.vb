@@ -47,10 +47,11 @@ Public Class Verifier5_4_4
         ' have a drawing, a chart part and the same tags.
         If workDrawingPart Is Nothing Then Return False
 
-        ' The first part related to the drawing is taken as the chart, so a drawing with several
-        ' related parts uses whichever one Parts yields first.
-        Dim workChartEx As IdPartPair = workDrawingPart.Parts.FirstOrDefault()
-        Dim answerChartEx As IdPartPair = answerDrawingPart.Parts.FirstOrDefault()
+        ' The first chartEx part related to the drawing is taken as the chart; a drawing with only
+        ' shapes or pictures fails.
+        Dim workChartEx As IdPartPair = workDrawingPart.Parts.FirstOrDefault(Function(p) TypeOf p.OpenXmlPart Is ExtendedChartPart)
+        Dim answerChartEx As IdPartPair = answerDrawingPart.Parts.FirstOrDefault(Function(p) TypeOf p.OpenXmlPart Is ExtendedChartPart)
+        If workChartEx Is Nothing Then Return False
 
         ' XmlDocument.GetElementsByTagName matches the qualified name, so these lookups find
         ' elements only when the file uses the cx and a prefixes exactly.

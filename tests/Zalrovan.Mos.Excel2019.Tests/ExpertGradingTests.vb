@@ -131,7 +131,7 @@ Public Class ExpertGradingTests
   <InlineData(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier4_5_3), "アンケート")>
   <InlineData(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier5_6_2), "筆記試験")>
   <InlineData(GetType(Global.Zalrovan.Mos.Excel2019.Verifier5_4_4), "返品理由")>
-  Public Sub ChartExTaskLooksUpTheDataNameWithoutTheCachedValues(verifierType As Type, sheetName As String)
+  Public Sub ChartExTaskLooksUpTheDataNameWithoutTheCachedValuesAndBehindAPicture(verifierType As Type, sheetName As String)
     Dim course = MakeCourse(verifierType)
     Dim task = GetTask(course, verifierType.Name.Substring(8).Replace("_"c, "-"c))
     SaveChartEx(course.GetAnswerFile(task.ProjectRow).FullName, sheetName, "A1:A3")
@@ -139,17 +139,8 @@ Public Class ExpertGradingTests
 
     Assert.True(Practise(task, "e" & task.Name & ".xlsx", Sub(p) SaveChartEx(p, sheetName, "A1:A3")))
     Assert.False(Practise(task, "e" & task.Name & ".xlsx", Sub(p) SaveChartEx(p, sheetName, "A1:A4")))
-  End Sub
-
-  <Fact>
-  Public Sub ChartExTaskFindsTheChartBehindAPicture()
-    Dim course = MakeCourse(GetType(Global.Zalrovan.Mos.Excel2019Ex.Verifier2_4_3))
-    Dim task = GetTask(course, "2-4-3")
-    SaveChartEx(course.GetAnswerFile(task.ProjectRow).FullName, "個人成績", "A1:A3")
-    SaveBook(Path.Combine(course.Folder.FullName, "e2-4-3.xlsx"), "個人成績", Sub(s) s.Cell("A1").Value = 60)
-
     ' 画像の後ろのグラフも採点する
-    Assert.True(Practise(task, "e2-4-3.xlsx", Sub(p) SaveChartEx(p, "個人成績", "A1:A3", True)))
+    Assert.True(Practise(task, "e" & task.Name & ".xlsx", Sub(p) SaveChartEx(p, sheetName, "A1:A3", True)))
   End Sub
 
   ''' <summary>E4:E18 に、行番号を {0} に入れた数式を書く</summary>
