@@ -4,7 +4,7 @@
 set -e
 cd "$(dirname "$0")"
 dotnet build -c Release Zalrovan.Mos.Excel2019.slnx -v q -nologo
-bin=002_ZalrovanMosExcel2019/src/bin/Release/net48
+bin=src/Zalrovan.Mos.Excel2019/bin/Release/net48
 cp stubs/bin/Release/net48/ExcelStandIn.dll stubs/bin/Release/net48/EPPlus.dll "$bin/"
 mkdir -p Data && ln -sfn "$PWD/Data" "$bin/Data"
 # Mono ではほかの mono プロセスの名前が実行ファイル名になるので、二重起動の確認が効くよう
