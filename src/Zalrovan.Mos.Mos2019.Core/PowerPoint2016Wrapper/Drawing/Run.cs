@@ -1,5 +1,3 @@
-using DocumentFormat.OpenXml.Drawing;
-
 namespace Zalrovan.Mos.Mos2019.Core.PowerPoint2016Wrapper.Drawing
 {
     /// <summary>

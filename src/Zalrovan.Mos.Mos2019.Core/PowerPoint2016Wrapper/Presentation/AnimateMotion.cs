@@ -1,21 +1,4 @@
-using C = DocumentFormat.OpenXml.Drawing;
-using D = DocumentFormat.OpenXml.Drawing.Diagrams;
-using Dgm14 = DocumentFormat.OpenXml.Office2010.Drawing.Diagram;
-using Ovml = DocumentFormat.OpenXml.Vml.Office;
-using O = DocumentFormat.OpenXml.Office;
-using Oetg = DocumentFormat.OpenXml.Office.CustomUI;
-using A14 = DocumentFormat.OpenXml.Office2010.Drawing;
-using P10 = DocumentFormat.OpenXml.Office2010.PowerPoint;
-using A16 = DocumentFormat.OpenXml.Office2016.Drawing;
-using A15 = DocumentFormat.OpenXml.Office2013.Drawing;
 using P = DocumentFormat.OpenXml.Presentation;
-using P14 = DocumentFormat.OpenXml.Office2010.PowerPoint;
-using P15 = DocumentFormat.OpenXml.Office2013.PowerPoint;
-using P159 = DocumentFormat.OpenXml.Office2013.PowerPoint.Roaming;
-using V = DocumentFormat.OpenXml.Vml;
-using Vt = DocumentFormat.OpenXml.VariantTypes;
-using Data =DocumentFormat.OpenXml.CustomXmlDataProperties;
-using O_new = DocumentFormat.OpenXml.Office2013.Word;
 namespace Zalrovan.Mos.Mos2019.Core.PowerPoint2016Wrapper.Presentation
 {
 	/// <summary>

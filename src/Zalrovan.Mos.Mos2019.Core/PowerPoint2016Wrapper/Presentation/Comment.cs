@@ -1,6 +1,3 @@
-using System;
-using P = DocumentFormat.OpenXml.Presentation;
-
 namespace Zalrovan.Mos.Mos2019.Core.PowerPoint2016Wrapper.Presentation
 {
     public class Comment : Wrapper<DocumentFormat.OpenXml.Presentation.Comment>
