@@ -20,11 +20,11 @@ namespace Zalrovan.Mos.Mos2019.Core.PowerPoint2016Wrapper.Presentation
 			// from that default.
 			if(source.Origin!=null)
 				_origin= source.Origin.Value;
-		if(source.Path!=null)
+			if(source.Path!=null)
 				_path= source.Path.Value;
-		if(source.PathEditMode!=null)
+			if(source.PathEditMode!=null)
 				_pathEditMode= source.PathEditMode.Value;
-		if(source.PointTypes!=null)
+			if(source.PointTypes!=null)
 				_pointTypes= source.PointTypes.Value;
 		}
 		public CommonBehavior CommonBehavior
