@@ -114,11 +114,11 @@ namespace Zalrovan.Mos.Mos2019.Core
             if (!HasSheets(workSheetIndex, answerSheetIndex)) return false;
             string work = WorkDocument.GetCellText(workSheetIndex, row, column);
             string answer = AnswerDocument.GetCellText(answerSheetIndex, row, column);
-            double w, a;
-            if (double.TryParse(work, NumberStyles.Float, CultureInfo.InvariantCulture, out w)
-                && double.TryParse(answer, NumberStyles.Float, CultureInfo.InvariantCulture, out a))
+            double workValue, answerValue;
+            if (double.TryParse(work, NumberStyles.Float, CultureInfo.InvariantCulture, out workValue)
+                && double.TryParse(answer, NumberStyles.Float, CultureInfo.InvariantCulture, out answerValue))
             {
-                return Math.Abs(w - a) <= 1e-9 * Math.Max(1, Math.Abs(a));
+                return Math.Abs(workValue - answerValue) <= 1e-9 * Math.Max(1, Math.Abs(answerValue));
             }
             return work == answer;
         }

@@ -95,9 +95,9 @@ namespace Zalrovan.Mos.Mos2019.Core
             {
                 foreach (string part in new[] { "tx", "cat", "val" })
                 {
-                    var w = workSeries[i].Elements().FirstOrDefault(e => e.LocalName == part);
-                    var a = answerSeries[i].Elements().FirstOrDefault(e => e.LocalName == part);
-                    if (SeriesSource(w) != SeriesSource(a)) return false;
+                    var workElement = workSeries[i].Elements().FirstOrDefault(e => e.LocalName == part);
+                    var answerElement = answerSeries[i].Elements().FirstOrDefault(e => e.LocalName == part);
+                    if (SeriesSource(workElement) != SeriesSource(answerElement)) return false;
                 }
                 if (MarkerSymbol(workSeries[i]) != MarkerSymbol(answerSeries[i])) return false;
             }

@@ -235,23 +235,23 @@ namespace Zalrovan.Mos.Mos2019.Core
         internal string GetCellFormulaText(int sheetIndex, int row, int column)
         {
             var cell = GetCell(sheetIndex, row, column);
-            var f = cell?.CellFormula;
-            if (f == null) return null;
-            if (f.FormulaType?.Value == S.CellFormulaValues.Shared && string.IsNullOrEmpty(f.Text) && f.SharedIndex != null)
+            var formula = cell?.CellFormula;
+            if (formula == null) return null;
+            if (formula.FormulaType?.Value == S.CellFormulaValues.Shared && string.IsNullOrEmpty(formula.Text) && formula.SharedIndex != null)
             {
-                uint si = f.SharedIndex.Value;
+                uint si = formula.SharedIndex.Value;
                 foreach (var (r, c, other) in EnumerateCells(GetWorkSheet(sheetIndex)))
                 {
-                    var mf = other.CellFormula;
-                    if (mf?.FormulaType?.Value == S.CellFormulaValues.Shared && mf.SharedIndex?.Value == si && !string.IsNullOrEmpty(mf.Text))
+                    var masterFormula = other.CellFormula;
+                    if (masterFormula?.FormulaType?.Value == S.CellFormulaValues.Shared && masterFormula.SharedIndex?.Value == si && !string.IsNullOrEmpty(masterFormula.Text))
                     {
-                        return ShiftReferences(mf.Text, row - r, column - c);
+                        return ShiftReferences(masterFormula.Text, row - r, column - c);
                     }
                 }
                 return null;
             }
-            if (f.FormulaType?.Value == S.CellFormulaValues.Array) return "{" + f.Text + "}";
-            return f.Text;
+            if (formula.FormulaType?.Value == S.CellFormulaValues.Array) return "{" + formula.Text + "}";
+            return formula.Text;
         }
 
         private static string RichText(OpenXmlElement item)
@@ -344,13 +344,13 @@ namespace Zalrovan.Mos.Mos2019.Core
             foreach (var part in sqref.Split(new[] { ' ', ',' }, StringSplitOptions.RemoveEmptyEntries))
             {
                 var ends = part.Split(':');
-                var a = ParseCell(ends[0]);
-                var b = ends.Length > 1 ? ParseCell(ends[1]) : a;
-                if (a == null || b == null) continue;
+                var start = ParseCell(ends[0]);
+                var end = ends.Length > 1 ? ParseCell(ends[1]) : start;
+                if (start == null || end == null) continue;
                 areas.Add(new Area
                 {
-                    Row1 = Math.Min(a.Value.Item1, b.Value.Item1), Column1 = Math.Min(a.Value.Item2, b.Value.Item2),
-                    Row2 = Math.Max(a.Value.Item1, b.Value.Item1), Column2 = Math.Max(a.Value.Item2, b.Value.Item2),
+                    Row1 = Math.Min(start.Value.Item1, end.Value.Item1), Column1 = Math.Min(start.Value.Item2, end.Value.Item2),
+                    Row2 = Math.Max(start.Value.Item1, end.Value.Item1), Column2 = Math.Max(start.Value.Item2, end.Value.Item2),
                 });
             }
             return areas;
