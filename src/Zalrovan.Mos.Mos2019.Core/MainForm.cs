@@ -88,8 +88,7 @@ namespace Zalrovan.Mos.Mos2019.Core
 
         private void Grade()
         {
-            var content = Current;
-            foreach (var result in content.Grade())
+            foreach (var result in Current.Grade())
             {
                 _resultList.Items.Add(result.Key.Name + "  " + (result.Value ? "○" : "×"));
             }
