@@ -25,7 +25,7 @@ namespace Zalrovan.Mos.Mos2019.Core.Tests
             protected override bool VerifyInner() { return Check(this); }
             public int Index(string name) { return WorkDocument.GetSheetIndex(name); }
             public bool Formula(int w, int row, int col, int a, List<string> expected = null) { return IsSameFormulaA1(w, row, col, a, expected); }
-            public bool FormulaOne(int w, int row, int col) { return IsSameFormulaA1(w, row, col, (List<string>)null, SheetIndexType.Work); }
+            public bool FormulaOne(int w, int row, int col) { return IsSameFormulaA1(w, row, col, null, SheetIndexType.Work); }
             public bool Text(int w, int a, int row, int col) { return IsSameString(w, a, row, col); }
             public bool Style(int w, int row, int col, int a) { return IsSameCellStyle(w, row, col, a); }
             public bool Rules(int w, string address, int a) { return IsSameConditionalFormatting(w, address, a); }
