@@ -48,9 +48,9 @@ namespace Zalrovan.Mos.Mos2019.Core.Tests
                 foreach (var cell in cells)
                 {
                     uint row = uint.Parse(cell.CellReference.Value.Substring(1));
-                    var r = data.Elements<S.Row>().GetEnumerator();
+                    var rows = data.Elements<S.Row>().GetEnumerator();
                     S.Row target = null;
-                    while (r.MoveNext()) if (r.Current.RowIndex.Value == row) target = r.Current;
+                    while (rows.MoveNext()) if (rows.Current.RowIndex.Value == row) target = rows.Current;
                     if (target == null) data.Append(target = new S.Row { RowIndex = row });
                     target.Append(cell);
                 }
