@@ -68,7 +68,7 @@ Public Class Verifier1_4_5
         Next
 
         'セルの位置が存在しなければfalse
-        If Not IsSameToCellAncor(workSheetIndex, answerSheetIndex) Then
+        If Not IsSameTwoCellAnchor(workSheetIndex, answerSheetIndex) Then
             Return False
         End If
 
@@ -106,28 +106,28 @@ Public Class Verifier1_4_5
     ''' </summary>
     Private Function IsSameLegend(workChart As Chart, answerChart As Chart) As Boolean
 
-        Dim workLengend As Legend = workChart.Legend
-        Dim answerLengend As Legend = answerChart.Legend
+        Dim workLegend As Legend = workChart.Legend
+        Dim answerLegend As Legend = answerChart.Legend
 
         '共に凡例がない場合はtrueとする
-        If workLengend Is Nothing AndAlso answerLengend Is Nothing Then
+        If workLegend Is Nothing AndAlso answerLegend Is Nothing Then
             Return True
         End If
         '片方にのみ存在する場合はFalse
-        If IsExistEither(workLengend, answerLengend) Then
+        If IsExistEither(workLegend, answerLegend) Then
             Return False
         End If
 
         '片方にのみ位置設定が存在する場合はFalse
-        If IsExistEither(answerLengend.LegendPosition, workLengend.LegendPosition) Then
+        If IsExistEither(answerLegend.LegendPosition, workLegend.LegendPosition) Then
             Return False
         End If
 
 
         ' When neither legend sets a position, both count as equal.
-        If answerLengend.LegendPosition Is Nothing = False Then
+        If answerLegend.LegendPosition Is Nothing = False Then
             '位置の設定が異なっていればFalse
-            If Not IsSameVal_OpenXmlSimpleType(workLengend.LegendPosition.Val, answerLengend.LegendPosition.Val, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workLegend.LegendPosition.Val, answerLegend.LegendPosition.Val, Nothing) Then
                 Return False
             End If
         End If
@@ -158,8 +158,8 @@ Public Class Verifier1_4_5
 
         ' These are the chart-level labels directly under the of-pie element, not labels set
         ' on a series.
-        Dim workDataLables As DataLabels = workOfPieChart.Elements(Of DataLabels)().FirstOrDefault()
-        Dim answerDataLables As DataLabels = answerOfPieChart.Elements(Of DataLabels)().FirstOrDefault()
+        Dim workDataLabels As DataLabels = workOfPieChart.Elements(Of DataLabels)().FirstOrDefault()
+        Dim answerDataLabels As DataLabels = answerOfPieChart.Elements(Of DataLabels)().FirstOrDefault()
 
         Dim workGapWidth As GapWidth = workOfPieChart.Elements(Of GapWidth)().FirstOrDefault()
         Dim answerGapWidth As GapWidth = answerOfPieChart.Elements(Of GapWidth)().FirstOrDefault()
@@ -183,23 +183,23 @@ Public Class Verifier1_4_5
             Return False
         End If
 
-        If Not IsSameDataLables(workDataLables, answerDataLables) Then
+        If Not IsSameDataLabels(workDataLabels, answerDataLabels) Then
             Return False
         End If
 
         ' Only the first series of each chart is compared.
-        Dim workPieChartSeriese = workOfPieChart.Elements(Of PieChartSeries)().FirstOrDefault()
-        Dim answerPieChartSeriese = answerOfPieChart.Elements(Of PieChartSeries)().FirstOrDefault()
+        Dim workPieChartSeries = workOfPieChart.Elements(Of PieChartSeries)().FirstOrDefault()
+        Dim answerPieChartSeries = answerOfPieChart.Elements(Of PieChartSeries)().FirstOrDefault()
 
-        If Not IsSameValues(workPieChartSeriese, answerPieChartSeriese) Then
+        If Not IsSameValues(workPieChartSeries, answerPieChartSeries) Then
             Return False
         End If
 
-        If Not IsSameDataPoints(workPieChartSeriese, answerPieChartSeriese) Then
+        If Not IsSameDataPoints(workPieChartSeries, answerPieChartSeries) Then
             Return False
         End If
 
-        If Not IsSameCategoryAxisData(workPieChartSeriese, answerPieChartSeriese) Then
+        If Not IsSameCategoryAxisData(workPieChartSeries, answerPieChartSeries) Then
             Return False
         End If
 
@@ -212,7 +212,7 @@ Public Class Verifier1_4_5
     ''' No labels on either side match, and labels on one side only fail. Each of the seven show
     ''' flags is then compared through IsSameBooleanTypeVal.
     ''' </summary>
-    Private Function IsSameDataLables(work As DataLabels, answer As DataLabels) As Boolean
+    Private Function IsSameDataLabels(work As DataLabels, answer As DataLabels) As Boolean
         If work Is Nothing AndAlso answer Is Nothing Then
             Return True
         End If
@@ -263,9 +263,9 @@ Public Class Verifier1_4_5
         Dim workValues As Values = work.Elements(Of Values)().FirstOrDefault()
         Dim answerValues As Values = answer.Elements(Of Values)().FirstOrDefault()
 
-        Dim workFormura = workValues.NumberReference.Formula.InnerText
-        Dim answerFormura = answerValues.NumberReference.Formula.InnerText
-        If Not workFormura.Equals(answerFormura) Then
+        Dim workFormula = workValues.NumberReference.Formula.InnerText
+        Dim answerFormula = answerValues.NumberReference.Formula.InnerText
+        If Not workFormula.Equals(answerFormula) Then
             Return False
         End If
 
@@ -330,19 +330,19 @@ Public Class Verifier1_4_5
         Dim workStringReference As StringReference = workCategoryAxisData.StringReference
         Dim answerStringReference As StringReference = answerCategoryAxisData.StringReference
 
-        Dim workFormualeu = workStringReference.Formula.InnerText
+        Dim workFormula = workStringReference.Formula.InnerText
         Dim answerFormula = answerStringReference.Formula.InnerText
 
-        If Not workFormualeu.Equals(answerFormula) Then
+        If Not workFormula.Equals(answerFormula) Then
             Return False
         End If
 
         ' PointCount is the number of cached categories; for example, 6 against 5 fails before
         ' the per-point loop.
-        Dim workCasheCount = workStringReference.StringCache.PointCount.Val
-        Dim answerCasheCount = answerStringReference.StringCache.PointCount.Val
+        Dim workCacheCount = workStringReference.StringCache.PointCount.Val
+        Dim answerCacheCount = answerStringReference.StringCache.PointCount.Val
 
-        If Not workCasheCount.Value = answerCasheCount.Value Then
+        If Not workCacheCount.Value = answerCacheCount.Value Then
             Return False
         End If
 
@@ -372,20 +372,20 @@ Public Class Verifier1_4_5
     ''' Both sheets must have the same number of two-cell anchors. Then the learner's
     ''' non-excluded chart must span rows 2 to 13, columns H to M.
     ''' </summary>
-    Private Function IsSameToCellAncor(workSheetIndex As Integer, answerSheetIndex As Integer) As Boolean
-        Dim workCellAncorss As IEnumerable(Of TwoCellAnchor) = WorkDocument.GetTwoCellAncor(workSheetIndex, False)
-        Dim answerCellAncorss As IEnumerable(Of TwoCellAnchor) = AnswerDocument.GetTwoCellAncor(answerSheetIndex, False)
+    Private Function IsSameTwoCellAnchor(workSheetIndex As Integer, answerSheetIndex As Integer) As Boolean
+        Dim workCellAnchors As IEnumerable(Of TwoCellAnchor) = WorkDocument.GetTwoCellAncor(workSheetIndex, False)
+        Dim answerCellAnchors As IEnumerable(Of TwoCellAnchor) = AnswerDocument.GetTwoCellAncor(answerSheetIndex, False)
 
         '要素数が異なっていればFalse
-        If Not workCellAncorss.Count.ToString.Equals(answerCellAncorss.Count.ToString) Then
+        If Not workCellAnchors.Count.ToString.Equals(answerCellAnchors.Count.ToString) Then
             Return False
         End If
 
         '比較対象のTwoCellAncorを入れるための変数
-        Dim workTargetCellAncor = New TwoCellAnchor
+        Dim workTargetCellAnchor = New TwoCellAnchor
 
         '要素数の分ループし比較（目視）
-        For Each work In workCellAncorss
+        For Each work In workCellAnchors
 
             Dim workGraphic As GraphicFrame = work.Elements(Of GraphicFrame)().FirstOrDefault()
             Dim workProfies = workGraphic.NonVisualGraphicFrameProperties.NonVisualDrawingProperties
@@ -396,19 +396,19 @@ Public Class Verifier1_4_5
                     Return False
                 Else
                     ' The last anchor that is not excluded becomes the target.
-                    workTargetCellAncor = work
+                    workTargetCellAnchor = work
                 End If
             End If
 
         Next
 
         '比較対象要素がない場合false
-        If workTargetCellAncor Is Nothing Then
+        If workTargetCellAnchor Is Nothing Then
             Return False
         End If
 
         '表示位置とサイズの不一致であればfalse
-        If Not IsSameCellAddress(workTargetCellAncor, 2, "H", 13, "M") Then
+        If Not IsSameCellAddress(workTargetCellAnchor, 2, "H", 13, "M") Then
             Return False
         End If
 
