@@ -25,25 +25,25 @@ Public Class Verifier1_4_5
 
         Dim workSheetIndex As Integer
         Dim answerSheetIndex As Integer
-        Dim workChart As IEnumerable(Of Chart)
-        Dim answerChart As IEnumerable(Of Chart)
+        Dim workCharts As IEnumerable(Of Chart)
+        Dim answerCharts As IEnumerable(Of Chart)
 
         '目的のシートを取得する
         workSheetIndex = WorkDocument.GetSheetIndex(TargetSheetName)
         answerSheetIndex = AnswerDocument.GetSheetIndex(TargetSheetName)
 
-        workChart = WorkDocument.GetCharts(workSheetIndex)
-        answerChart = AnswerDocument.GetCharts(answerSheetIndex)
+        workCharts = WorkDocument.GetCharts(workSheetIndex)
+        answerCharts = AnswerDocument.GetCharts(answerSheetIndex)
 
         '個数が異なっていればfalse
-        If Not workChart.Count.ToString.Equals(answerChart.Count.ToString) Then
+        If Not workCharts.Count.ToString.Equals(answerCharts.Count.ToString) Then
             Return False
         End If
 
         'グラフ内の特定グラフ以外のグラフを取り出す
         Dim workTargetChart As New Chart
         ' The last chart whose title differs from the excluded title, or that has no title, becomes the target.
-        For Each work In workChart
+        For Each work In workCharts
             If work.Title?.InnerText = NontargetGraphName Then
             Else
                 If workTargetChart Is Nothing Then
@@ -56,7 +56,7 @@ Public Class Verifier1_4_5
 
 
         Dim answerTargetChart As New Chart
-        For Each answer In answerChart
+        For Each answer In answerCharts
             If answer.Title.InnerText = NontargetGraphName Then
             Else
                 If answerTargetChart Is Nothing Then
@@ -347,16 +347,16 @@ Public Class Verifier1_4_5
         End If
 
         'StringPointの取得
-        Dim workStringPoint = workStringReference.StringCache.Elements(Of StringPoint).ToList()
-        Dim answerStringPoint = answerStringReference.StringCache.Elements(Of StringPoint).ToList()
+        Dim workStringPoints = workStringReference.StringCache.Elements(Of StringPoint).ToList()
+        Dim answerStringPoints = answerStringReference.StringCache.Elements(Of StringPoint).ToList()
 
         ' Points are compared by position, so reordered categories fail.
-        For i As Integer = 0 To workStringPoint.Count - 1
+        For i As Integer = 0 To workStringPoints.Count - 1
 
-            Dim workString = workStringPoint(i)
-            Dim answerString = answerStringPoint(i)
+            Dim workStringPoint = workStringPoints(i)
+            Dim answerStringPoint = answerStringPoints(i)
 
-            If Not workString.NumericValue.InnerText.Equals(answerString.NumericValue.InnerText) Then
+            If Not workStringPoint.NumericValue.InnerText.Equals(answerStringPoint.NumericValue.InnerText) Then
                 Return False
             End If
 
@@ -388,11 +388,11 @@ Public Class Verifier1_4_5
         For Each work In workCellAnchors
 
             Dim workGraphic As GraphicFrame = work.Elements(Of GraphicFrame)().FirstOrDefault()
-            Dim workProfies = workGraphic.NonVisualGraphicFrameProperties.NonVisualDrawingProperties
+            Dim workDrawingProperties = workGraphic.NonVisualGraphicFrameProperties.NonVisualDrawingProperties
             '非共通の名前を持つグラフか、Idで比較
 
-            If Not workProfies.Name.Value.Equals(NontargetGraph) Then
-                If workProfies.Id.InnerText.Equals(NonTargetGraphId) Then
+            If Not workDrawingProperties.Name.Value.Equals(NontargetGraph) Then
+                If workDrawingProperties.Id.InnerText.Equals(NonTargetGraphId) Then
                     Return False
                 Else
                     ' The last anchor that is not excluded becomes the target.
