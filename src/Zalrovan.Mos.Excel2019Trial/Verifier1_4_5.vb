@@ -17,8 +17,8 @@ Public Class Verifier1_4_5
     ''' <summary>
     ''' These identify the chart that is left out, by drawing name, title and drawing id.
     ''' </summary>
-    Private Const NontargetGraph As String = "グラフ 1"
-    Private Const NontargetGraphName As String = "商品別売上数"
+    Private Const NonTargetGraphName As String = "グラフ 1"
+    Private Const NonTargetGraphTitle As String = "商品別売上数"
     Private Const NonTargetGraphId As String = "2"
 
     Protected Overrides Function VerifyInner() As Boolean
@@ -44,7 +44,7 @@ Public Class Verifier1_4_5
         Dim workTargetChart As New Chart
         ' The last chart whose title differs from the excluded title, or that has no title, becomes the target.
         For Each work In workCharts
-            If work.Title?.InnerText = NontargetGraphName Then
+            If work.Title?.InnerText = NonTargetGraphTitle Then
             Else
                 If workTargetChart Is Nothing Then
                     Return False
@@ -57,7 +57,7 @@ Public Class Verifier1_4_5
 
         Dim answerTargetChart As New Chart
         For Each answer In answerCharts
-            If answer.Title.InnerText = NontargetGraphName Then
+            If answer.Title.InnerText = NonTargetGraphTitle Then
             Else
                 If answerTargetChart Is Nothing Then
                     Return False
@@ -391,7 +391,7 @@ Public Class Verifier1_4_5
             Dim workDrawingProperties = workGraphic.NonVisualGraphicFrameProperties.NonVisualDrawingProperties
             '非共通の名前を持つグラフか、Idで比較
 
-            If Not workDrawingProperties.Name.Value.Equals(NontargetGraph) Then
+            If Not workDrawingProperties.Name.Value.Equals(NonTargetGraphName) Then
                 If workDrawingProperties.Id.InnerText.Equals(NonTargetGraphId) Then
                     Return False
                 Else
