@@ -33,31 +33,31 @@ Public Class Verifier1_3_2
         If workSheetIndex < 0 Then Return False
 
         ' 指定範囲のテーブルが作成されているか
-        Dim tableRange As Table = New Table
+        Dim workTable As Table = New Table
         If isVerifyRealInner Then
             ' The reference is compared as an exact string, so the address must be written exactly
             ' as in the constant.
-            tableRange = WorkDocument.GetTables(workSheetIndex).FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetRealAddress))
-            If tableRange Is Nothing Then
-                tableRange = WorkDocument.GetTables(workSheetIndex).FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
+            workTable = WorkDocument.GetTables(workSheetIndex).FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetRealAddress))
+            If workTable Is Nothing Then
+                workTable = WorkDocument.GetTables(workSheetIndex).FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
             End If
         Else
-            tableRange = WorkDocument.GetTables(workSheetIndex).FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
+            workTable = WorkDocument.GetTables(workSheetIndex).FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
         End If
-        If tableRange Is Nothing Then Return False
+        If workTable Is Nothing Then Return False
 
         ' テーブル設定
-        Dim tableRangeAnswer As Table = New Table
+        Dim answerTable As Table = New Table
         If isVerifyRealInner Then
             ' In real-value mode the answer table is looked up by A3:G39 only, with no fallback.
-            tableRangeAnswer = AnswerDocument.GetTables(answerSheetIndex).FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetRealAddress))
+            answerTable = AnswerDocument.GetTables(answerSheetIndex).FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetRealAddress))
         Else
-            tableRangeAnswer = AnswerDocument.GetTables(answerSheetIndex).FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
+            answerTable = AnswerDocument.GetTables(answerSheetIndex).FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
         End If
 
         ' テーブル名とテーブルのスタイル設定が同じであることを検証する
-        If Not IsSameVal_OpenXmlSimpleType(tableRange.Name, tableRangeAnswer.Name, Nothing) Then Return False
-        If Not IsSameTableStyleWithoutTotalRow(tableRange, tableRangeAnswer) Then Return False
+        If Not IsSameVal_OpenXmlSimpleType(workTable.Name, answerTable.Name, Nothing) Then Return False
+        If Not IsSameTableStyleWithoutTotalRow(workTable, answerTable) Then Return False
 
         Return True
     End Function
