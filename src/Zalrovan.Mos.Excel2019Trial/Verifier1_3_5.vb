@@ -46,9 +46,6 @@ Public Class Verifier1_3_5
             Return False
         End If
 
-        Dim workStyleInfo = workTable.TableStyleInfo
-        Dim answerStyleInfo = answerTable.TableStyleInfo
-
         ''行[集計行を表示する]が同じ設定かの確認
         If Not IsSameVal_OpenXmlSimpleType(Of BooleanValue)(answerTable.TotalsRowShown, workTable.TotalsRowShown, Nothing) Then
             Return False
