@@ -1,7 +1,6 @@
 Imports DocumentFormat.OpenXml.Spreadsheet
 Imports DocumentFormat.OpenXml
 Imports Zalrovan.Mos.Mos2019.Core
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Checks that the table at A3:G39 has the same totals-row setup as the model answer.

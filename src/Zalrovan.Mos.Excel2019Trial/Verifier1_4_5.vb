@@ -1,6 +1,4 @@
-Imports DocumentFormat.OpenXml
 Imports Zalrovan.Mos.Mos2019.Core
-Imports System.Windows.Forms
 Imports DocumentFormat.OpenXml.Drawing.Charts
 Imports DocumentFormat.OpenXml.Drawing.Spreadsheet
 
