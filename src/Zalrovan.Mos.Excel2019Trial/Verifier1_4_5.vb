@@ -159,9 +159,6 @@ Public Class Verifier1_4_5
         Dim workDataLabels As DataLabels = workOfPieChart.Elements(Of DataLabels)().FirstOrDefault()
         Dim answerDataLabels As DataLabels = answerOfPieChart.Elements(Of DataLabels)().FirstOrDefault()
 
-        Dim workGapWidth As GapWidth = workOfPieChart.Elements(Of GapWidth)().FirstOrDefault()
-        Dim answerGapWidth As GapWidth = answerOfPieChart.Elements(Of GapWidth)().FirstOrDefault()
-
 
         Dim workSecondSize = workOfPieChart.Elements(Of SecondPieSize)().FirstOrDefault()
         Dim answerSecondSize = answerOfPieChart.Elements(Of SecondPieSize)().FirstOrDefault()
