@@ -1,7 +1,6 @@
 Imports DocumentFormat.OpenXml.Spreadsheet
 Imports DocumentFormat.OpenXml
 Imports Zalrovan.Mos.Mos2019.Core
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Checks that the table at A3:G39 has the same totals-row setup as the model answer.
@@ -45,9 +44,6 @@ Public Class Verifier1_3_5
         If workTable Is Nothing Then
             Return False
         End If
-
-        Dim workStyleInfo = workTable.TableStyleInfo
-        Dim answerStyleInfo = answerTable.TableStyleInfo
 
         ''行[集計行を表示する]が同じ設定かの確認
         If Not IsSameVal_OpenXmlSimpleType(Of BooleanValue)(answerTable.TotalsRowShown, workTable.TotalsRowShown, Nothing) Then
