@@ -17,8 +17,8 @@ Public Class Verifier1_5_1
 		End If
 		Dim targetSheetFormatPr As SheetFormatProperties = WorkDocument.GetWorkSheet(sheetIndex).Elements(Of SheetFormatProperties)().FirstOrDefault()
 
-		Dim answerIdex As Integer = AnswerDocument.GetSheetIndex(SheetName)
-		Dim answerSheetFormatPr As SheetFormatProperties = AnswerDocument.GetWorkSheet(answerIdex).Elements(Of SheetFormatProperties)().FirstOrDefault()
+		Dim answerIndex As Integer = AnswerDocument.GetSheetIndex(SheetName)
+		Dim answerSheetFormatPr As SheetFormatProperties = AnswerDocument.GetWorkSheet(answerIndex).Elements(Of SheetFormatProperties)().FirstOrDefault()
 		' Outline levels are stored on sheetFormatPr, so a learner sheet without it, or without
 		' either outline level, fails.
 		If targetSheetFormatPr Is Nothing OrElse targetSheetFormatPr.OutlineLevelColumn Is Nothing OrElse targetSheetFormatPr.OutlineLevelRow Is Nothing Then
@@ -35,7 +35,7 @@ Public Class Verifier1_5_1
 		End If
 
 		Dim targetColumns As Columns = WorkDocument.GetWorkSheet(sheetIndex).Elements(Of Columns)().FirstOrDefault()
-		Dim originColumns As Columns = AnswerDocument.GetWorkSheet(answerIdex).Elements(Of Columns)().FirstOrDefault()
+		Dim originColumns As Columns = AnswerDocument.GetWorkSheet(answerIndex).Elements(Of Columns)().FirstOrDefault()
 		If targetColumns Is Nothing Then
 			Return False
 		End If
@@ -77,7 +77,7 @@ Public Class Verifier1_5_1
 		Next
 
 		Dim targetSheetData As SheetData = WorkDocument.GetWorkSheet(sheetIndex).Elements(Of SheetData)().FirstOrDefault()
-		Dim originSheetData As SheetData = AnswerDocument.GetWorkSheet(answerIdex).Elements(Of SheetData)().FirstOrDefault()
+		Dim originSheetData As SheetData = AnswerDocument.GetWorkSheet(answerIndex).Elements(Of SheetData)().FirstOrDefault()
 		Dim originRows As IEnumerable(Of Row) = originSheetData.Descendants(Of Row)()
 		Dim targetRows As IEnumerable(Of Row) = targetSheetData.Descendants(Of Row)()
 		If Not originRows.Count() = targetRows.Count Then

@@ -51,10 +51,10 @@ Public Class Verifier2_3_4
 		If Not workVAxisList.Count = answerVAxisList.Count Then Return False
 
 		For workVAxisIndex As Integer = 0 To workVAxisList.Count - 1
-			Dim workAxix = workVAxisList(workVAxisIndex)
-			Dim answerAxix = answerVAxisList(workVAxisIndex)
+			Dim workAxis = workVAxisList(workVAxisIndex)
+			Dim answerAxis = answerVAxisList(workVAxisIndex)
 
-			If Not IsSameValueAxis(workAxix, answerAxix) Then Return False
+			If Not IsSameValueAxis(workAxis, answerAxis) Then Return False
 		Next
 
 		Return True

@@ -65,9 +65,9 @@ Public Class Verifier3_1_1
                 Dim formulaTemp6 As String = String.Format("VLOOKUP(C{0},部屋一覧!$G$9:$H$12,2,", row)
 
                 '後でちゃんと静的な値に評価される場合に処理を通す
-                Dim IsHaveInACoorectWay As Boolean = formulaA1.Contains(formulaTemp5) OrElse formulaA1.Contains(formulaTemp6)
+                Dim IsHaveInACorrectWay As Boolean = formulaA1.Contains(formulaTemp5) OrElse formulaA1.Contains(formulaTemp6)
 
-                If IsHaveInACoorectWay = False Then
+                If IsHaveInACorrectWay = False Then
                     '数式を静的な値に変換する』をして完成状態を作成しようと思うとこのエラーに陥る
                     Return False
                 End If

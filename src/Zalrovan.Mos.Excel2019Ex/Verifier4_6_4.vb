@@ -5,12 +5,12 @@ Public Class Verifier4_6_4
 
     Protected Overloads Overrides Function VerifyInner() As Boolean
         ' Passes only when the VBAWarnings registry key exists and its value is 2.
-        Dim vbaWarnigs As RegistoryInfo(Of Int32) = ExcelRegistry(Of Int32).VBAWarnings.GetRegistoryInfo()
-        If Not vbaWarnigs.HasKey Then
+        Dim vbaWarnings As RegistoryInfo(Of Int32) = ExcelRegistry(Of Int32).VBAWarnings.GetRegistoryInfo()
+        If Not vbaWarnings.HasKey Then
             Return False
         End If
 
-        If Not vbaWarnigs.Value = 2 Then
+        If Not vbaWarnings.Value = 2 Then
             Return False
         End If
 

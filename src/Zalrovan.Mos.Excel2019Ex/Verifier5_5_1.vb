@@ -33,13 +33,13 @@ Public Class Verifier5_5_1
 
         ' The first chart on each sheet supplies the title and axis compared below.
         Dim chart_workSheet As DocumentFormat.OpenXml.Drawing.Charts.Chart = WorkDocument.GetCharts(workSheetIdx).FirstOrDefault()
-        Dim chart_asnwerSheet As DocumentFormat.OpenXml.Drawing.Charts.Chart = AnswerDocument.GetCharts(answerSheetIdx).FirstOrDefault()
+        Dim chart_answerSheet As DocumentFormat.OpenXml.Drawing.Charts.Chart = AnswerDocument.GetCharts(answerSheetIdx).FirstOrDefault()
 
         ' 2.グラフタイトル
         If chart_workSheet Is Nothing Then
             Return False
         End If
-        If Not Me.IsSameGraphTitle(chart_workSheet, chart_asnwerSheet) Then
+        If Not Me.IsSameGraphTitle(chart_workSheet, chart_answerSheet) Then
             Return False
         End If
 
@@ -54,7 +54,7 @@ Public Class Verifier5_5_1
             Return False
         End If
         Dim crosses As String = catAxis.GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.Crosses)().Val
-        Dim crosses_Answer As String = chart_asnwerSheet.PlotArea.GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.CategoryAxis)().GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.Crosses)().Val
+        Dim crosses_Answer As String = chart_answerSheet.PlotArea.GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.CategoryAxis)().GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Charts.Crosses)().Val
         ' Calling Equals on the answer value makes a missing work value compare as False
         ' instead of throwing.
         If Not crosses_Answer.Equals(crosses) Then
