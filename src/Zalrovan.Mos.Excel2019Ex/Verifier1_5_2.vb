@@ -176,9 +176,9 @@ Public Class Verifier1_5_2
 	''' <returns>SortedDictionary</returns>
 	Private Function GetDefinedNameDictionary(ChartEx As OpenXmlPart) As SortedDictionary(Of String, String)
 		Dim dictionary = New SortedDictionary(Of String, String)()
-		Dim nodes As XmlNodeList = GetXmlNodeListByTagName(ChartEx, TagCxChartdata)
+		Dim dataNodes As XmlNodeList = GetXmlNodeListByTagName(ChartEx, TagCxChartdata)
 		' Only the first cx:data element is read. Any later data blocks are not compared.
-		Dim chartData As XmlNode = nodes.Item(0)
+		Dim chartData As XmlNode = dataNodes.Item(0)
 		Dim chartNodeList As XmlNodeList = chartData.ChildNodes
 		For Each chartNode As XmlNode In chartNodeList
 			Select Case chartNode.Name
@@ -192,10 +192,10 @@ Public Class Verifier1_5_2
 			End Select
 		Next
 
-		Dim nodes1 As XmlNodeList = GetXmlNodeListByTagName(ChartEx, TagCxTxData)
+		Dim txDataNodes As XmlNodeList = GetXmlNodeListByTagName(ChartEx, TagCxTxData)
 		' txData is optional. The series name formula is added only when it is present.
-		If nodes1.Count > 0 Then
-			Dim txData As XmlNode = nodes1.Item(0)
+		If txDataNodes.Count > 0 Then
+			Dim txData As XmlNode = txDataNodes.Item(0)
 			Dim txDataNodeList As XmlNodeList = txData.ChildNodes
 			For Each chartNode As XmlNode In txDataNodeList
 				Select Case chartNode.Name

@@ -54,11 +54,11 @@ Public Class Verifier2_5_1
     ''' <remarks></remarks>
     Protected Overrides Function VerifyInner() As Boolean
 
-        Dim targetOffsetIndex As Integer = WorkDocument.GetSheetIndex(TargetSheetName)
-        Dim targetAnswerOffsetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
+        Dim targetSheetIndex As Integer = WorkDocument.GetSheetIndex(TargetSheetName)
+        Dim answerSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
 
         ' 指定されたシートが存在するか
-        If targetOffsetIndex < 0 Then
+        If targetSheetIndex < 0 Then
             Return False
         End If
 
@@ -77,7 +77,7 @@ Public Class Verifier2_5_1
         Next
 
         ' 対象のセルの数式が期待値と異なる場合にNG
-        If (Not Me.IsSameFormulaA1(targetOffsetIndex, row, column, targetAnswerOffsetIndex, expectedFormulaA1List)) Then
+        If (Not Me.IsSameFormulaA1(targetSheetIndex, row, column, answerSheetIndex, expectedFormulaA1List)) Then
             Return False
         End If
 

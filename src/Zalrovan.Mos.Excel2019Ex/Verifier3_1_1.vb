@@ -54,10 +54,10 @@ Public Class Verifier3_1_1
             Dim formulaTemp4 As String = String.Format("VLOOKUP(C{0},部屋一覧!$G$9:$H$12,2,TRUE)", row)
 
             ' とりうる数式の候補が含まれている場合は通す
-            Dim _tempList As New List(Of String)({formulaTemp1, formulaTemp2, formulaTemp3, formulaTemp4})
+            Dim acceptedFormulaList As New List(Of String)({formulaTemp1, formulaTemp2, formulaTemp3, formulaTemp4})
 
             '2013で入力オートフォーマット[引数は 1: =VLOOKUP(C4,$G$9:$H$12,2,FALSE)、2: =VLOOKUP(C4,$G$9:$H$12,2,0)が入ってしまう問題]
-            If _tempList.Contains(formulaA1) = False Then
+            If acceptedFormulaList.Contains(formulaA1) = False Then
 
                 ' These prefixes stop before the fourth argument, so any other fourth argument
                 ' goes on to the value check and the exclusion check.

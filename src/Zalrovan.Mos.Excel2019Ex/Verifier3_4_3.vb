@@ -21,10 +21,10 @@ Public Class Verifier3_4_3
 
         ' The last cache field holds the calculated field. Its XML is compared with all spaces
         ' removed. The answer's "'請求金額（税別）'*1.1" is also accepted when written as "*110%".
-        Dim fieldX As String = workPivotTablePart.PivotTableCacheDefinitionPart.PivotCacheDefinition.CacheFields.LastChild.OuterXml.Replace(" ", "")
-        Dim fieldY As String = answerPivotTablePart.PivotTableCacheDefinitionPart.PivotCacheDefinition.CacheFields.LastChild.OuterXml.Replace(" ", "")
+        Dim workCacheField As String = workPivotTablePart.PivotTableCacheDefinitionPart.PivotCacheDefinition.CacheFields.LastChild.OuterXml.Replace(" ", "")
+        Dim answerCacheField As String = answerPivotTablePart.PivotTableCacheDefinitionPart.PivotCacheDefinition.CacheFields.LastChild.OuterXml.Replace(" ", "")
 
-        If (fieldY.Equals(fieldX) Or fieldY.Replace("'請求金額（税別）'*1.1", "'請求金額（税別）'*110%").Equals(fieldX)) Then
+        If (answerCacheField.Equals(workCacheField) Or answerCacheField.Replace("'請求金額（税別）'*1.1", "'請求金額（税別）'*110%").Equals(workCacheField)) Then
         Else
             Return False
         End If

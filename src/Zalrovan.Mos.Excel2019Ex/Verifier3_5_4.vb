@@ -10,11 +10,11 @@ Public Class Verifier3_5_4
         Dim workSheetIndex As Integer = Me.WorkDocument.GetSheetIndex(SheetName)
         Dim answerSheetIndex As Integer = Me.AnswerDocument.GetSheetIndex(SheetName)
         ' The first pivot table definition (index 0) on 会員集計 must match in both workbooks.
-        Dim workPortStart As PivotTableDefinition = Me.WorkDocument.GetPivotTableDefinition(workSheetIndex, 0)
+        Dim workPivotTableDefinition As PivotTableDefinition = Me.WorkDocument.GetPivotTableDefinition(workSheetIndex, 0)
 
-        Dim answerPortStart As PivotTableDefinition = Me.AnswerDocument.GetPivotTableDefinition(answerSheetIndex, 0)
+        Dim answerPivotTableDefinition As PivotTableDefinition = Me.AnswerDocument.GetPivotTableDefinition(answerSheetIndex, 0)
 
-        If Not Me.IsSamePivotTableDefinition(workPortStart, answerPortStart) Then Return False
+        If Not Me.IsSamePivotTableDefinition(workPivotTableDefinition, answerPivotTableDefinition) Then Return False
 
         Return True
     End Function

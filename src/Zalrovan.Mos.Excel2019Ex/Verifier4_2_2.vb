@@ -43,12 +43,12 @@ Public Class Verifier4_2_2
                 Return False
             End If
         Else
-            Dim rtc As RealTestContent = DirectCast(TestManager.Instance.CurrentTestContent, RealTestContent)
+            Dim content As RealTestContent = DirectCast(TestManager.Instance.CurrentTestContent, RealTestContent)
             ' DirectCast throws InvalidCastException rather than returning Nothing when the stored
             ' objects are of another type.
-            Dim stt As Excel16Manager.Excel15Status = DirectCast(rtc.LastStatuses(Me.TaskRow.ProjectRow), Excel16Manager.Excel15Status)
+            Dim lastStatus As Excel16Manager.Excel15Status = DirectCast(content.LastStatuses(Me.TaskRow.ProjectRow), Excel16Manager.Excel15Status)
 
-            If Not stt.WorkBookMacroNames.Contains(TargetMacroName) Then
+            If Not lastStatus.WorkBookMacroNames.Contains(TargetMacroName) Then
                 Return False
             End If
         End If

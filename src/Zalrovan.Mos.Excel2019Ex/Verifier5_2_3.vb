@@ -15,11 +15,11 @@ Public Class Verifier5_2_3
         Dim answerSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
         'シート保護の条件を確認する
         '作業者及び模範解答のブックでシート保護が含まれている
-        Dim workBuiltInSheetPropertyInformationType As SheetProtection = WorkDocument.GetSheetProtection(workSheetIndex)
-        Dim answerBuiltInSheetPropertyInformationType As SheetProtection = AnswerDocument.GetSheetProtection(answerSheetIndex)
+        Dim workSheetProtection As SheetProtection = WorkDocument.GetSheetProtection(workSheetIndex)
+        Dim answerSheetProtection As SheetProtection = AnswerDocument.GetSheetProtection(answerSheetIndex)
         ' Protection settings are compared first, and a mismatch returns before the ranges are
         ' looked at.
-        Dim isSame As Boolean = IsSameSheetProtection(workBuiltInSheetPropertyInformationType, answerBuiltInSheetPropertyInformationType)
+        Dim isSame As Boolean = IsSameSheetProtection(workSheetProtection, answerSheetProtection)
         If isSame = False Then Return False
 
         'パスワード不要で他のユーザーが範囲を編集できる条件を確認する

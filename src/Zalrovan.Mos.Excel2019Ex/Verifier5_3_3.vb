@@ -17,13 +17,13 @@ Public Class Verifier5_3_3
     Protected Overrides Function VerifyInner() As Boolean
         Dim workSheetIdx As Integer = WorkDocument.GetSheetIndex(TargetSheetName)
         Dim columnNumber As Integer = SpreadsheetDocument.GetColumnNumberFromLetter("C")
-        For rowNumberTmp As Integer = 7 To 9
+        For rowNumber As Integer = 7 To 9
             ' The typed Nothing picks the overload whose last parameter is a list of strings.
-            If Not IsSameFormulaA1(workSheetIdx, rowNumberTmp, columnNumber, CType(Nothing, List(Of String))) Then
+            If Not IsSameFormulaA1(workSheetIdx, rowNumber, columnNumber, CType(Nothing, List(Of String))) Then
                 Return False
             End If
             ' This overload takes the sheet name, not an index.
-            If Not IsSameString(TargetSheetName, rowNumberTmp, columnNumber) Then
+            If Not IsSameString(TargetSheetName, rowNumber, columnNumber) Then
                 Return False
             End If
         Next

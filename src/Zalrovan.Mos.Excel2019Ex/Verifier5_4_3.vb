@@ -82,11 +82,11 @@ Public Class Verifier5_4_3
             ' Items are compared by the shared value and its Unused flag, not by atom. The
             ' same value can sit at different positions in the two caches.
             For i As Integer = 0 To selectedItems.Count - 1
-                Dim workIndexTemp As Integer = selectedItems(i)
-                Dim answerIndexTemp As Integer = selectedItems_Answer(i)
+                Dim workItemIndex As Integer = selectedItems(i)
+                Dim answerItemIndex As Integer = selectedItems_Answer(i)
 
-                Dim item As DocumentFormat.OpenXml.Spreadsheet.NumberItem = sharedItems(workIndexTemp)
-                Dim item_Answer As DocumentFormat.OpenXml.Spreadsheet.NumberItem = sharedItems_Answer(answerIndexTemp)
+                Dim item As DocumentFormat.OpenXml.Spreadsheet.NumberItem = sharedItems(workItemIndex)
+                Dim item_Answer As DocumentFormat.OpenXml.Spreadsheet.NumberItem = sharedItems_Answer(answerItemIndex)
 
                 If Not IsSameVal_OpenXmlSimpleType(item.Unused, item_Answer.Unused) Then
                     Return False

@@ -114,22 +114,22 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
             Throw New ArgumentNullException()
         End If
 
-        Dim x As New System.Xml.XmlDocument()
+        Dim chartExXmlDocument As New System.Xml.XmlDocument()
         ' With no resolver, loading fetches no external DTDs or entities.
-        x.XmlResolver = Nothing
+        chartExXmlDocument.XmlResolver = Nothing
         Using stream As IO.Stream = openXmlPart.GetStream()
-            x.Load(stream)
+            chartExXmlDocument.Load(stream)
         End Using
         Dim list As New List(Of T)
-        Dim xmlNodeList = x.GetElementsByTagName(tagName)
+        Dim xmlNodeList = chartExXmlDocument.GetElementsByTagName(tagName)
 
         ' T needs a public constructor taking one String; each element is rebuilt from its outer
         ' XML.
-        Dim [cType] = GetType(T).GetConstructor(New List(Of Type)({GetType(String)}).ToArray())
+        Dim constructor = GetType(T).GetConstructor(New List(Of Type)({GetType(String)}).ToArray())
 
         For i = 0 To xmlNodeList.Count() - 1
             Dim xmlNode = xmlNodeList(i)
-            list.Add([cType].Invoke(New List(Of Object)({xmlNode.OuterXml}).ToArray()))
+            list.Add(constructor.Invoke(New List(Of Object)({xmlNode.OuterXml}).ToArray()))
         Next
 
         Return list
@@ -145,12 +145,12 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
             Throw New ArgumentNullException()
         End If
 
-        Dim x As New System.Xml.XmlDocument()
-        x.XmlResolver = Nothing
+        Dim chartExXmlDocument As New System.Xml.XmlDocument()
+        chartExXmlDocument.XmlResolver = Nothing
         Using stream As IO.Stream = openXmlPart.GetStream()
-            x.Load(stream)
+            chartExXmlDocument.Load(stream)
         End Using
-        Dim xmlNodeList = x.GetElementsByTagName(tagName)
+        Dim xmlNodeList = chartExXmlDocument.GetElementsByTagName(tagName)
 
         Return xmlNodeList
 
