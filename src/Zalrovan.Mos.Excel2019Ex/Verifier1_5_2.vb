@@ -45,13 +45,13 @@ Public Class Verifier1_5_2
 		End If
 
 		For i = 0 To targetSeriesList.Count() - 1
-			Dim targetChart As XmlNode = targetSeriesList(i)
-			Dim answerChart As XmlNode = answerSeriesList(i)
+			Dim targetSeries As XmlNode = targetSeriesList(i)
+			Dim answerSeries As XmlNode = answerSeriesList(i)
 
-			Dim targetLayoutId As XmlAttribute = targetChart.Attributes(LayoutId)
+			Dim targetLayoutId As XmlAttribute = targetSeries.Attributes(LayoutId)
 			' Series are paired by document order, and each layoutId must match its
 			' counterpart in the answer.
-			If targetLayoutId Is Nothing OrElse Not answerChart.Attributes(LayoutId).Value.Equals(targetLayoutId.Value) Then
+			If targetLayoutId Is Nothing OrElse Not answerSeries.Attributes(LayoutId).Value.Equals(targetLayoutId.Value) Then
 				Return False
 			End If
 
@@ -132,17 +132,17 @@ Public Class Verifier1_5_2
 		Using stream As IO.Stream = openXmlPart.GetStream()
 			currentChartEx.Load(stream)
 		End Using
-		Dim paragraphs = New List(Of T)
-		Dim paragraphNodeList As XmlNodeList = currentChartEx.GetElementsByTagName(tagName)
+		Dim elements = New List(Of T)
+		Dim nodeList As XmlNodeList = currentChartEx.GetElementsByTagName(tagName)
 		' T must have a public constructor that takes one String. Open XML element types have
 		' one that takes outer XML, so each matched node is rebuilt as a typed element from
 		' its OuterXml.
 		Dim constructorInfo As Reflection.ConstructorInfo = GetType(T).GetConstructor(New List(Of Type)({GetType(String)}).ToArray())
-		For i = 0 To paragraphNodeList.Count() - 1
-			Dim node As XmlNode = paragraphNodeList(i)
-			paragraphs.Add(CType(constructorInfo.Invoke(New List(Of Object)({node.OuterXml}).ToArray()), T))
+		For i = 0 To nodeList.Count() - 1
+			Dim node As XmlNode = nodeList(i)
+			elements.Add(CType(constructorInfo.Invoke(New List(Of Object)({node.OuterXml}).ToArray()), T))
 		Next
-		Return paragraphs
+		Return elements
 	End Function
 
 	''' <summary>

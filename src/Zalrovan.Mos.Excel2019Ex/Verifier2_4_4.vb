@@ -65,37 +65,37 @@ Public Class Verifier2_4_4
 
         ' Column ranges are later compared by position, so both sheets must list the same col
         ' elements in the same order.
-        Dim workSheetColumn As IEnumerable(Of DocumentFormat.OpenXml.Spreadsheet.Column) = workSheetColumns.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Column)
-        Dim answerSheetColumn As IEnumerable(Of DocumentFormat.OpenXml.Spreadsheet.Column) = answerSheetColumns.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Column)
+        Dim workSheetColumnList As IEnumerable(Of DocumentFormat.OpenXml.Spreadsheet.Column) = workSheetColumns.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Column)
+        Dim answerSheetColumnList As IEnumerable(Of DocumentFormat.OpenXml.Spreadsheet.Column) = answerSheetColumns.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Column)
 
         ' The count check runs first so the indexed loop below never reads past the end of the
         ' shorter list.
-        If (workSheetColumn.Count <> answerSheetColumn.Count) Then
+        If (workSheetColumnList.Count <> answerSheetColumnList.Count) Then
             Return False
         Else
-            For i As Integer = 0 To workSheetColumn.Count - 1
-                Dim workSheetCells As DocumentFormat.OpenXml.Spreadsheet.Column = workSheetColumn(i)
-                Dim answerSheetCells As DocumentFormat.OpenXml.Spreadsheet.Column = answerSheetColumn(i)
+            For i As Integer = 0 To workSheetColumnList.Count - 1
+                Dim workSheetColumn As DocumentFormat.OpenXml.Spreadsheet.Column = workSheetColumnList(i)
+                Dim answerSheetColumn As DocumentFormat.OpenXml.Spreadsheet.Column = answerSheetColumnList(i)
                 ' Min and Max together give the span of one col element. A range split into two
                 ' elements fails even if it looks the same on screen.
-                If (Not Me.IsSameVal_OpenXmlSimpleType(workSheetCells.Min, answerSheetCells.Min, Nothing)) Then
+                If (Not Me.IsSameVal_OpenXmlSimpleType(workSheetColumn.Min, answerSheetColumn.Min, Nothing)) Then
                     Return False
                 End If
-                If (Not Me.IsSameVal_OpenXmlSimpleType(workSheetCells.Max, answerSheetCells.Max, Nothing)) Then
+                If (Not Me.IsSameVal_OpenXmlSimpleType(workSheetColumn.Max, answerSheetColumn.Max, Nothing)) Then
                     Return False
                 End If
-                If (Not Me.IsSameVal_OpenXmlSimpleType(workSheetCells.CustomWidth, answerSheetCells.CustomWidth, Nothing)) Then
+                If (Not Me.IsSameVal_OpenXmlSimpleType(workSheetColumn.CustomWidth, answerSheetColumn.CustomWidth, Nothing)) Then
                     Return False
                 End If
                 ' Hidden and Collapsed carry the result of hiding the grouped columns with the
                 ' outline button.
-                If (Not Me.IsSameVal_OpenXmlSimpleType(workSheetCells.Hidden, answerSheetCells.Hidden, Nothing)) Then
+                If (Not Me.IsSameVal_OpenXmlSimpleType(workSheetColumn.Hidden, answerSheetColumn.Hidden, Nothing)) Then
                     Return False
                 End If
-                If (Not Me.IsSameVal_OpenXmlSimpleType(workSheetCells.Collapsed, answerSheetCells.Collapsed, Nothing)) Then
+                If (Not Me.IsSameVal_OpenXmlSimpleType(workSheetColumn.Collapsed, answerSheetColumn.Collapsed, Nothing)) Then
                     Return False
                 End If
-                If (Not Me.IsSameVal_OpenXmlSimpleType(workSheetCells.CustomWidth, answerSheetCells.CustomWidth, Nothing)) Then
+                If (Not Me.IsSameVal_OpenXmlSimpleType(workSheetColumn.CustomWidth, answerSheetColumn.CustomWidth, Nothing)) Then
                     Return False
                 End If
             Next
@@ -133,11 +133,11 @@ Public Class Verifier2_4_4
         End If
 
         ' セルの数式
-        Dim cellName() As String = {"E", "G", "I", "J"}
+        Dim columnNames() As String = {"E", "G", "I", "J"}
         ' Four columns times five rows gives 20 formula cells, each compared with the answer
         ' sheet.
         Dim rows() As Integer = {29, 56, 81, 108, 109}
-        For Each columnName As String In cellName
+        For Each columnName As String In columnNames
             Dim column As Integer = SpreadsheetDocument.GetColumnNumberFromLetter(columnName)
             For Each row In rows
                 If (Not Me.IsSameFormulaA1(targetSheetIndex, row, column, answerSheetIndex, Nothing)) Then

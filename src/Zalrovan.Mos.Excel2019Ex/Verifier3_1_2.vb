@@ -96,21 +96,21 @@ Public Class Verifier3_1_2
             Return False
         End If
 
-        Dim workTexts As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Paragraph) = workTitle.Descendants(Of DocumentFormat.OpenXml.Drawing.Paragraph)()
-        Dim answerTexts As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Paragraph) = answerTitle.Descendants(Of DocumentFormat.OpenXml.Drawing.Paragraph)()
+        Dim workParagraphs As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Paragraph) = workTitle.Descendants(Of DocumentFormat.OpenXml.Drawing.Paragraph)()
+        Dim answerParagraphs As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Paragraph) = answerTitle.Descendants(Of DocumentFormat.OpenXml.Drawing.Paragraph)()
 
         ' The paragraph count is compared first, so the same text split over a different number of
         ' lines fails.
-        If (workTexts.Count <> answerTexts.Count) Then
+        If (workParagraphs.Count <> answerParagraphs.Count) Then
             Return False
         Else
 
             ' Runs are joined with no separator, so "A" plus "B" equals "AB" whatever formatting
             ' split them.
-            Dim workTextBuilder As String = Me.GetGraphTitle(workChart)
-            Dim answerTextBuilder As String = Me.GetGraphTitle(answerChart)
+            Dim workTitleText As String = Me.GetGraphTitle(workChart)
+            Dim answerTitleText As String = Me.GetGraphTitle(answerChart)
 
-            If (Not workTextBuilder.Equals(answerTextBuilder)) Then
+            If (Not workTitleText.Equals(answerTitleText)) Then
                 Return False
             End If
         End If

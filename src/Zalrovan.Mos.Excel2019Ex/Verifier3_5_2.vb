@@ -56,12 +56,12 @@ Public Class Verifier3_5_2
                     'NG
                     Return False
                 Else
-                    Dim workCalcFormulaAddress As String = workCalcFormula.InnerText
-                    Dim answerCalcFormulaAddress As String = answerCalcFormula.InnerText
+                    Dim workCalcFormulaText As String = workCalcFormula.InnerText
+                    Dim answerCalcFormulaText As String = answerCalcFormula.InnerText
                     ' The formula passes if its text equals the answer's or appears in
                     ' ExpectedFormulaList.
-                    If workCalcFormulaAddress = answerCalcFormulaAddress Then
-                    ElseIf ExpectedFormulaList.Contains(workCalcFormulaAddress) Then
+                    If workCalcFormulaText = answerCalcFormulaText Then
+                    ElseIf ExpectedFormulaList.Contains(workCalcFormulaText) Then
                         '考えうる式の場合は良しとする
                     Else
                         Return False

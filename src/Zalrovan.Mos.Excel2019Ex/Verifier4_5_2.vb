@@ -12,11 +12,11 @@ Public Class Verifier4_5_2
     Private Const TargetAddress As String = "C4:G7 C9:G11"
 
     Protected Overrides Function VerifyInner() As Boolean
-        Dim oldIndex As Integer = WorkDocument.GetSheetIndex(SheetName)
+        Dim workIndex As Integer = WorkDocument.GetSheetIndex(SheetName)
         Dim answerIndex As Integer = AnswerDocument.GetSheetIndex(SheetName)
 
         '20191213 修正 MOSEX19-1010 MOSEX19-1011 Start.
-        If Not Me.IsSameConditionalFormatting(oldIndex, TargetAddress, answerIndex, Nothing) Then
+        If Not Me.IsSameConditionalFormatting(workIndex, TargetAddress, answerIndex, Nothing) Then
             Return False
         End If
         '20191213 修正 MOSEX19-1010 MOSEX19-1011 End.

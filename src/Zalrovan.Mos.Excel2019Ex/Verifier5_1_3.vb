@@ -29,11 +29,11 @@ Public Class Verifier5_1_3
         If isSame = False Then Return False
 
         ' グラフタイトルが同じである
-        Dim workDoughnutChart As Chart = WorkDocument.GetCharts(workSheetIndex).FirstOrDefault()
-        Dim answerDoughnutChart As Chart = AnswerDocument.GetCharts(answerSheetIndex).FirstOrDefault()
+        Dim workChart As Chart = WorkDocument.GetCharts(workSheetIndex).FirstOrDefault()
+        Dim answerChart As Chart = AnswerDocument.GetCharts(answerSheetIndex).FirstOrDefault()
         ' A work sheet without a chart fails here, before the title is compared.
-        If workDoughnutChart Is Nothing Then Return False
-        isSame = IsSameGraphTitle(workDoughnutChart, answerDoughnutChart)
+        If workChart Is Nothing Then Return False
+        isSame = IsSameGraphTitle(workChart, answerChart)
         If isSame = False Then Return False
 
         ' グラフのスタイルIDを確認する
@@ -48,11 +48,11 @@ Public Class Verifier5_1_3
 
         ' Elements(Of DataLabels) returns only direct children of the doughnut chart element.
         ' Labels set at this level are compared; per-series label settings are not read.
-        Dim workDoughnutChart2 As DocumentFormat.OpenXml.Drawing.Charts.DoughnutChart = WorkDocument.GetDoughnutCharts(workSheetIndex).FirstOrDefault()
-        Dim answerDoughnutChart2 As DocumentFormat.OpenXml.Drawing.Charts.DoughnutChart = AnswerDocument.GetDoughnutCharts(answerSheetIndex).FirstOrDefault()
-        If workDoughnutChart2 Is Nothing Then Return False
-        Dim workDataLabels As DataLabels = workDoughnutChart2.Elements(Of DataLabels)().FirstOrDefault()
-        Dim answerDataLabels As DataLabels = answerDoughnutChart2.Elements(Of DataLabels)().FirstOrDefault()
+        Dim workDoughnutChart As DocumentFormat.OpenXml.Drawing.Charts.DoughnutChart = WorkDocument.GetDoughnutCharts(workSheetIndex).FirstOrDefault()
+        Dim answerDoughnutChart As DocumentFormat.OpenXml.Drawing.Charts.DoughnutChart = AnswerDocument.GetDoughnutCharts(answerSheetIndex).FirstOrDefault()
+        If workDoughnutChart Is Nothing Then Return False
+        Dim workDataLabels As DataLabels = workDoughnutChart.Elements(Of DataLabels)().FirstOrDefault()
+        Dim answerDataLabels As DataLabels = answerDoughnutChart.Elements(Of DataLabels)().FirstOrDefault()
         If workDataLabels Is Nothing Then Return False
 
         '凡例キーの表示有無が一致している

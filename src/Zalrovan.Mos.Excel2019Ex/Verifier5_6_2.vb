@@ -87,16 +87,16 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
             Return False
         End If
 
-        Dim workGraphTitleElement = Me.GetElementsByTagName(Of Run)(workChartEx, TagARun)
-        If workGraphTitleElement.Count = 0 Then
+        Dim workRuns = Me.GetElementsByTagName(Of Run)(workChartEx, TagARun)
+        If workRuns.Count = 0 Then
             Return False
         End If
 
-        Dim answerGraphTitleElement = Me.GetElementsByTagName(Of Run)(answerChartEx, TagARun)
+        Dim answerRuns = Me.GetElementsByTagName(Of Run)(answerChartEx, TagARun)
 
         'グラフタイトルが解答データと同じかを確認する
-        Dim workGraphTitle = Me.GetGraphTitle(workGraphTitleElement)
-        Dim answerGraphTitle = Me.GetGraphTitle(answerGraphTitleElement)
+        Dim workGraphTitle = Me.GetGraphTitle(workRuns)
+        Dim answerGraphTitle = Me.GetGraphTitle(answerRuns)
         If Not workGraphTitle.Equals(answerGraphTitle) Then
             Return False
         End If
@@ -239,12 +239,12 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
 
         For Each pair In workDictionary
 
-            ' The answer must hold every key the work holds, or tagname stays empty and the check
+            ' The answer must hold every key the work holds, or answerValue stays empty and the check
             ' fails. Keys found only in the answer are not checked.
-            Dim tagname As String = Nothing
-            answerDictionary.TryGetValue(pair.Key, tagname)
+            Dim answerValue As String = Nothing
+            answerDictionary.TryGetValue(pair.Key, answerValue)
 
-            If String.IsNullOrEmpty(tagname) Then
+            If String.IsNullOrEmpty(answerValue) Then
                 Return False
             End If
 
@@ -253,7 +253,7 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
             ' when both names have the same Text.
             Dim workDefinedName = WorkDocument.GetDefinedNames(workSheetIndex).FirstOrDefault(Function(d) d.Name.Value.Equals(pair.Value))
 
-            Dim answerDefinedName = AnswerDocument.GetDefinedNames(answerSheetIndex).FirstOrDefault(Function(d) d.Name.Value.Equals(tagname))
+            Dim answerDefinedName = AnswerDocument.GetDefinedNames(answerSheetIndex).FirstOrDefault(Function(d) d.Name.Value.Equals(answerValue))
 
             If workDefinedName Is Nothing OrElse Not answerDefinedName.Text.Equals(workDefinedName.Text) Then
                 Return False
