@@ -165,8 +165,7 @@ Public Class Verifier1_5_2
 			currentChartEx.Load(stream)
 		End Using
 
-		Dim nodeList As XmlNodeList = currentChartEx.GetElementsByTagName(tagName)
-		Return nodeList
+		Return currentChartEx.GetElementsByTagName(tagName)
 	End Function
 
 	''' <summary>

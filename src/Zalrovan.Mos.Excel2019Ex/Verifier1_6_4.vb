@@ -6,8 +6,7 @@ Public Class Verifier1_6_4
 	Protected Overrides Function VerifyInner() As Boolean
 		' This verifier reads neither workbook. The result is whatever
 		' Excel16Manager.Excel15Status.ExcelEx1_6_4Result holds when it is called.
-		Dim excelEx1_6_4Result = Excel16Manager.Excel15Status.ExcelEx1_6_4Result
-		Return excelEx1_6_4Result
+		Return Excel16Manager.Excel15Status.ExcelEx1_6_4Result
 	End Function
 
 End Class

@@ -200,8 +200,7 @@ Public Class Verifier2_4_3
 			doc.Load(stream)
 		End Using
 
-		Dim nodelist As Xml.XmlNodeList = doc.GetElementsByTagName(tagName)
-		Return nodelist
+		Return doc.GetElementsByTagName(tagName)
 	End Function
 
 

@@ -66,7 +66,7 @@ Public Class Verifier2_5_2
             '実行時は最新の状態を取得する
             realTestContent = CType(TestManager.Instance.CurrentTestContent, RealTestContent)
             ' CType throws if the current test content is not a RealTestContent.
-            excelStatus = CType(realTestContent.LastStatuses(Me.TaskRow.ProjectRow), Excel16Manager.Excel15Status)
+            excelStatus = realTestContent.LastStatuses(Me.TaskRow.ProjectRow)
 
             ' If no status was recorded for this project, the check fails.
             If excelStatus Is Nothing Then

@@ -25,8 +25,8 @@ Public Class Verifier3_4_1
         Else
             ' サインインコンテンツ
             Dim content As RealTestContent = CType(TestManager.Instance.CurrentTestContent, RealTestContent)
-            ' Both CType calls throw if the stored content or status is of another type.
-            Dim lastStatus As Excel16Manager.Excel15Status = CType(content.LastStatuses(MyBase.TaskRow.ProjectRow), Excel16Manager.Excel15Status)
+            ' The CType call throws if the stored content is of another type.
+            Dim lastStatus As Excel16Manager.Excel15Status = content.LastStatuses(MyBase.TaskRow.ProjectRow)
             If Not lastStatus.WorkBookMacroNames.Contains(TargetMacroName) Then Return False
         End If
 

@@ -45,8 +45,8 @@ Public Class Verifier4_2_2
         Else
             Dim content As RealTestContent = DirectCast(TestManager.Instance.CurrentTestContent, RealTestContent)
             ' DirectCast throws InvalidCastException rather than returning Nothing when the stored
-            ' objects are of another type.
-            Dim lastStatus As Excel16Manager.Excel15Status = DirectCast(content.LastStatuses(Me.TaskRow.ProjectRow), Excel16Manager.Excel15Status)
+            ' content is of another type.
+            Dim lastStatus As Excel16Manager.Excel15Status = content.LastStatuses(Me.TaskRow.ProjectRow)
 
             If Not lastStatus.WorkBookMacroNames.Contains(TargetMacroName) Then
                 Return False

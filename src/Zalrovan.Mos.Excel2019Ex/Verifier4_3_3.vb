@@ -46,10 +46,10 @@ Public Class Verifier4_3_3
         End If
         ' The marker row and column are compared as text. Only the starting cell must match;
         ' offsets and the end marker are ignored.
-        If Not DirectCast(answTwoCellAnchor.FromMarker, MarkerType).RowId.Text.Equals(DirectCast(workTwoCellAnchor.FromMarker, MarkerType).RowId.Text) Then
+        If Not answTwoCellAnchor.FromMarker.RowId.Text.Equals(workTwoCellAnchor.FromMarker.RowId.Text) Then
             Return False
         End If
-        If Not DirectCast(answTwoCellAnchor.FromMarker, MarkerType).ColumnId.Text.Equals(DirectCast(workTwoCellAnchor.FromMarker, MarkerType).ColumnId.Text) Then
+        If Not answTwoCellAnchor.FromMarker.ColumnId.Text.Equals(workTwoCellAnchor.FromMarker.ColumnId.Text) Then
             Return False
         End If
 

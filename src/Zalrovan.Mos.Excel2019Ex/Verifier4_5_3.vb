@@ -179,10 +179,7 @@ Public Class Verifier4_5_3
             chartExXmlDocument.Load(stream)
         End Using
 
-        Dim nodeList As XmlNodeList = chartExXmlDocument.GetElementsByTagName(tagName)
-
-
-        Return nodeList
+        Return chartExXmlDocument.GetElementsByTagName(tagName)
     End Function
 
 

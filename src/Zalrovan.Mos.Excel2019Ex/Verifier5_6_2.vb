@@ -150,9 +150,7 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
         Using stream As IO.Stream = openXmlPart.GetStream()
             chartExXmlDocument.Load(stream)
         End Using
-        Dim xmlNodeList = chartExXmlDocument.GetElementsByTagName(tagName)
-
-        Return xmlNodeList
+        Return chartExXmlDocument.GetElementsByTagName(tagName)
 
     End Function
 
