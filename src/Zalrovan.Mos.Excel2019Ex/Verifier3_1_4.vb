@@ -9,8 +9,6 @@ Public Class Verifier3_1_4
     Protected Overrides Function VerifyInner() As Boolean
         Dim workSheetIndex As Integer = Me.WorkDocument.GetSheetIndex(TargetSheetName)
         Dim answerSheetIndex As Integer = Me.AnswerDocument.GetSheetIndex(TargetSheetName)
-        Dim workSheetName As String = ""
-        Dim answerSheetName As String = ""
 
         If workSheetIndex < 0 Then Return False
 

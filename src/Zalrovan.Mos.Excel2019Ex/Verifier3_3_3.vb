@@ -11,8 +11,6 @@ Public Class Verifier3_3_3
 
         Dim workSheetIndex As Integer = Me.WorkDocument.GetSheetIndex(TargetSheetName)
         Dim answerSheetIndex As Integer = Me.AnswerDocument.GetSheetIndex(TargetSheetName)
-        Dim workSheetName As String = ""
-        Dim answerSheetName As String = ""
 
         If workSheetIndex < 0 Then Return False
 

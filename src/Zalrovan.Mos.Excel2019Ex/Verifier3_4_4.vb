@@ -30,8 +30,6 @@ Public Class Verifier3_4_4
     Protected Overrides Function VerifyInner() As Boolean
         Dim workSheetIndex As Integer = Me.WorkDocument.GetSheetIndex(TargetSheetName)
         Dim answerSheetIndex As Integer = Me.AnswerDocument.GetSheetIndex(TargetSheetName)
-        Dim workSheetName As String = ""
-        Dim answerSheetName As String = ""
 
         If workSheetIndex = -1 OrElse answerSheetIndex = -1 Then Return False
 
