@@ -1,8 +1,4 @@
-Imports System.Xml
-Imports DocumentFormat.OpenXml
-Imports DocumentFormat.OpenXml.Packaging
 Imports DocumentFormat.OpenXml.Spreadsheet
-Imports DocumentFormat.OpenXml.Validation
 Imports Zalrovan.Mos.Mos2019.Core
  
 Public Class Verifier1_5_1

@@ -1,4 +1,3 @@
-Imports System.Linq
 Imports Zalrovan.Mos.Mos2019.Core
 
 ''' <summary>

@@ -1,5 +1,3 @@
-Imports DocumentFormat.OpenXml
-Imports DocumentFormat.OpenXml.Spreadsheet
 Imports Zalrovan.Mos.Mos2019.Core
 
 Public Class Verifier3_2_2

@@ -1,5 +1,4 @@
 Imports System.Collections.Generic
-Imports DocumentFormat.OpenXml
 Imports DocumentFormat.OpenXml.Spreadsheet
 Imports Zalrovan.Mos.Mos2019.Core
 

@@ -1,8 +1,5 @@
 Imports System.Linq
-Imports DocumentFormat.OpenXml
-Imports DocumentFormat.OpenXml.Spreadsheet
 Imports Zalrovan.Mos.Mos2019.Core
-Imports DocumentFormat.OpenXml.Packaging
 Imports DocumentFormat.OpenXml.Drawing.Charts
 
 ''' <summary>

@@ -1,5 +1,3 @@
-Imports DocumentFormat.OpenXml.Spreadsheet
-
 Imports Zalrovan.Mos.Mos2019.Core
 
 Public Class Verifier4_5_2

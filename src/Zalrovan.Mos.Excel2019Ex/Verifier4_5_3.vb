@@ -1,12 +1,8 @@
 Imports DocumentFormat.OpenXml.Spreadsheet
 Imports DocumentFormat.OpenXml.Packaging
 Imports Zalrovan.Mos.Mos2019.Core
-Imports DocumentFormat.OpenXml.Drawing
 Imports System.Text
 Imports System.Xml
-Imports DocumentFormat.OpenXml.Drawing.Charts
-Imports DocumentFormat.OpenXml
-
 Imports System.Reflection
 Imports System.Linq
 

@@ -1,9 +1,4 @@
-Imports DocumentFormat.OpenXml
 Imports Zalrovan.Mos.Mos2019.Core
-
-Imports DocumentFormat.OpenXml.Packaging
-Imports DocumentFormat.OpenXml.Drawing
-Imports DocumentFormat.OpenXml.Drawing.Charts
 
 Public Class Verifier4_6_1
     Inherits AbstractSpreadsheetVerifier

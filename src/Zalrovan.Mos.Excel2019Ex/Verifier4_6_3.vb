@@ -1,4 +1,3 @@
-Imports DocumentFormat.OpenXml.Spreadsheet
 Imports DocumentFormat.OpenXml.Packaging
 Imports System.Linq
 Imports Zalrovan.Mos.Mos2019.Core

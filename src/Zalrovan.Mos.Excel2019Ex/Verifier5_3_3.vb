@@ -1,6 +1,4 @@
-Imports DocumentFormat.OpenXml.Spreadsheet
 Imports Zalrovan.Mos.Mos2019.Core
-Imports System
 Imports System.Collections.Generic
 
 ' 問題5.3.3

@@ -1,5 +1,3 @@
-Imports System
-
 ' 問題5.3.4
 Public Class Verifier5_3_4
     Inherits Zalrovan.Mos.Mos2019.Core.AbstractSpreadsheetVerifier

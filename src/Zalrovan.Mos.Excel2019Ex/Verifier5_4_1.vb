@@ -1,6 +1,4 @@
-Imports DocumentFormat.OpenXml.Spreadsheet
 Imports Zalrovan.Mos.Mos2019.Core
-Imports System
 
 Public Class Verifier5_4_1
     Inherits AbstractSpreadsheetVerifier

@@ -1,4 +1,3 @@
-Imports System
 Imports System.Collections.Generic
 Imports System.Linq
 Imports DocumentFormat.OpenXml.Spreadsheet

@@ -1,8 +1,6 @@
-Imports System
 Imports System.Collections.Generic
 Imports System.Linq
 Imports DocumentFormat.OpenXml.Drawing
-Imports DocumentFormat.OpenXml.Drawing.Charts
 Imports Zalrovan.Mos.Mos2019.Core
 
 Public Class Verifier5_5_1

@@ -1,5 +1,3 @@
-Imports System
-Imports DocumentFormat.OpenXml.Spreadsheet
 Imports Zalrovan.Mos.Mos2019.Core
 
 Public Class Verifier5_5_4

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Text
 Imports System.Xml
 Imports DocumentFormat.OpenXml.Drawing
