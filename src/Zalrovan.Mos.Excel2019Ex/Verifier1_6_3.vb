@@ -7,14 +7,14 @@ Public Class Verifier1_6_3
 	''' <summary>
 	''' This list is an instance field, so it is rebuilt for each verifier instance.
 	''' </summary>
-	Private _expectedFormulaA1List As List(Of String)
+	Private _expectedFormulaBaseList As List(Of String)
 	Private ReadOnly Property ExpectedFormulaBaseList As List(Of String)
 		Get
-			If _expectedFormulaA1List Is Nothing Then
-				_expectedFormulaA1List = New List(Of String)
-				_expectedFormulaA1List.Add("AVERAGEIF(テーブル1[曜日],[@曜日],テーブル1[入場者数])")
+			If _expectedFormulaBaseList Is Nothing Then
+				_expectedFormulaBaseList = New List(Of String)
+				_expectedFormulaBaseList.Add("AVERAGEIF(テーブル1[曜日],[@曜日],テーブル1[入場者数])")
 			End If
-			Return _expectedFormulaA1List
+			Return _expectedFormulaBaseList
 		End Get
 	End Property
 

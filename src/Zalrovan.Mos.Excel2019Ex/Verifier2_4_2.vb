@@ -12,7 +12,7 @@ Public Class Verifier2_4_2
 	''' <summary>
 	''' This list is per instance, not shared.
 	''' </summary>
-	Private _expectedFormulaA1List As List(Of String)
+	Private _expectedFormulaBaseList As List(Of String)
 	''' <summary>
 	''' {0} takes the row number, and doubled braces become literal braces after String.Format,
 	''' which matches the array-formula form. Row 4 gives _xlfn.IFS(I4&gt;=160,"A",...). IFS is
@@ -20,14 +20,14 @@ Public Class Verifier2_4_2
 	''' </summary>
 	Private ReadOnly Property ExpectedFormulaBaseList() As List(Of String)
 		Get
-			If _expectedFormulaA1List Is Nothing Then
-				_expectedFormulaA1List = New List(Of String)
-				_expectedFormulaA1List.Add("_xlfn.IFS(I{0}>=160,""A"",I{0}>=100,""B"",TRUE,""C"")")
-				_expectedFormulaA1List.Add("_xlfn.IFS(I{0}>=160,""A"",I{0}>=100,""B"",I{0}<100,""C"")")
-				_expectedFormulaA1List.Add("{{_xlfn.IFS(I{0}>=160,""A"",I{0}>=100,""B"",TRUE,""C"")}}")
-				_expectedFormulaA1List.Add("{{_xlfn.IFS(I{0}>=160,""A"",I{0}>=100,""B"",I{0}<100,""C"")}}")
+			If _expectedFormulaBaseList Is Nothing Then
+				_expectedFormulaBaseList = New List(Of String)
+				_expectedFormulaBaseList.Add("_xlfn.IFS(I{0}>=160,""A"",I{0}>=100,""B"",TRUE,""C"")")
+				_expectedFormulaBaseList.Add("_xlfn.IFS(I{0}>=160,""A"",I{0}>=100,""B"",I{0}<100,""C"")")
+				_expectedFormulaBaseList.Add("{{_xlfn.IFS(I{0}>=160,""A"",I{0}>=100,""B"",TRUE,""C"")}}")
+				_expectedFormulaBaseList.Add("{{_xlfn.IFS(I{0}>=160,""A"",I{0}>=100,""B"",I{0}<100,""C"")}}")
 			End If
-			Return _expectedFormulaA1List
+			Return _expectedFormulaBaseList
 		End Get
 	End Property
 

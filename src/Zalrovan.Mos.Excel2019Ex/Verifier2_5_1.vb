@@ -22,7 +22,7 @@ Public Class Verifier2_5_1
     ''' <summary>
     ''' 分離した数式のリスト
     ''' </summary>
-    Private _expectedFormulaA1List As List(Of String)
+    Private _expectedFormulaBaseList As List(Of String)
 
 #End Region
 
@@ -37,11 +37,11 @@ Public Class Verifier2_5_1
     Private ReadOnly Property ExpectedFormulaBaseList() As List(Of String)
         Get
             ' The list is built once per instance on first access and holds only TODAY().
-            If _expectedFormulaA1List Is Nothing Then
-                _expectedFormulaA1List = New List(Of String)
-                _expectedFormulaA1List.Add("TODAY()")
+            If _expectedFormulaBaseList Is Nothing Then
+                _expectedFormulaBaseList = New List(Of String)
+                _expectedFormulaBaseList.Add("TODAY()")
             End If
-            Return _expectedFormulaA1List
+            Return _expectedFormulaBaseList
         End Get
     End Property
 
