@@ -1,6 +1,3 @@
-Imports System.Linq
-
-
 Imports Zalrovan.Mos.Mos2019.Core
 
 ''' <summary>
@@ -38,11 +35,6 @@ Public Class Verifier2_5_2
         End Get
     End Property
 
-    ''' <summary>
-    ''' 対象のセルのリスト
-    ''' </summary>
-    Private Shared _targetCells As List(Of String)
-
 #End Region
 
     ''' <summary>
@@ -66,7 +58,7 @@ Public Class Verifier2_5_2
             '実行時は最新の状態を取得する
             realTestContent = CType(TestManager.Instance.CurrentTestContent, RealTestContent)
             ' CType throws if the current test content is not a RealTestContent.
-            excelStatus = CType(realTestContent.LastStatuses(Me.TaskRow.ProjectRow), Excel16Manager.Excel15Status)
+            excelStatus = realTestContent.LastStatuses(Me.TaskRow.ProjectRow)
 
             ' If no status was recorded for this project, the check fails.
             If excelStatus Is Nothing Then

@@ -1,4 +1,3 @@
-Imports DocumentFormat.OpenXml
 Imports DocumentFormat.OpenXml.Spreadsheet
 Imports Zalrovan.Mos.Mos2019.Core
 
@@ -11,8 +10,6 @@ Public Class Verifier3_3_3
 
         Dim workSheetIndex As Integer = Me.WorkDocument.GetSheetIndex(TargetSheetName)
         Dim answerSheetIndex As Integer = Me.AnswerDocument.GetSheetIndex(TargetSheetName)
-        Dim workSheetName As String = ""
-        Dim answerSheetName As String = ""
 
         If workSheetIndex < 0 Then Return False
 

@@ -1,12 +1,8 @@
 Imports DocumentFormat.OpenXml.Spreadsheet
 Imports DocumentFormat.OpenXml.Packaging
 Imports Zalrovan.Mos.Mos2019.Core
-Imports DocumentFormat.OpenXml.Drawing
 Imports System.Text
 Imports System.Xml
-Imports DocumentFormat.OpenXml.Drawing.Charts
-Imports DocumentFormat.OpenXml
-
 Imports System.Reflection
 Imports System.Linq
 
@@ -35,7 +31,6 @@ Public Class Verifier4_5_3
     Private Const TagARun As String = "a:r"
 
     Private Const LayoutId As String = "layoutId"
-    Private Const GapWidth As String = "gapWidth"
 
     Protected Overrides Function VerifyInner() As Boolean
         Dim workIndex As Integer = WorkDocument.GetSheetIndex(Verifier4_5_3.TargetSheetName)
@@ -179,10 +174,7 @@ Public Class Verifier4_5_3
             chartExXmlDocument.Load(stream)
         End Using
 
-        Dim nodeList As XmlNodeList = chartExXmlDocument.GetElementsByTagName(tagName)
-
-
-        Return nodeList
+        Return chartExXmlDocument.GetElementsByTagName(tagName)
     End Function
 
 

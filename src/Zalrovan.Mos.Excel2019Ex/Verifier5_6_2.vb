@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Text
 Imports System.Xml
 Imports DocumentFormat.OpenXml.Drawing
@@ -19,7 +18,6 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
     Private Const TagCxFormula = "cx:f"
     Private Const TagCxSeries = "cx:series"
     Private Const TagCxBinSize = "cx:binSize"
-    Private Const TagAParagraph = "a:p"
     Private Const TagARun = "a:r"
     Private Const LayoutId = "layoutId"
     Private Const Val = "val"
@@ -87,16 +85,16 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
             Return False
         End If
 
-        Dim workGraphTitleElement = Me.GetElementsByTagName(Of Run)(workChartEx, TagARun)
-        If workGraphTitleElement.Count = 0 Then
+        Dim workRuns = Me.GetElementsByTagName(Of Run)(workChartEx, TagARun)
+        If workRuns.Count = 0 Then
             Return False
         End If
 
-        Dim answerGraphTitleElement = Me.GetElementsByTagName(Of Run)(answerChartEx, TagARun)
+        Dim answerRuns = Me.GetElementsByTagName(Of Run)(answerChartEx, TagARun)
 
         'グラフタイトルが解答データと同じかを確認する
-        Dim workGraphTitle = Me.GetGraphTitle(workGraphTitleElement)
-        Dim answerGraphTitle = Me.GetGraphTitle(answerGraphTitleElement)
+        Dim workGraphTitle = Me.GetGraphTitle(workRuns)
+        Dim answerGraphTitle = Me.GetGraphTitle(answerRuns)
         If Not workGraphTitle.Equals(answerGraphTitle) Then
             Return False
         End If
@@ -114,22 +112,22 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
             Throw New ArgumentNullException()
         End If
 
-        Dim x As New System.Xml.XmlDocument()
+        Dim chartExXmlDocument As New System.Xml.XmlDocument()
         ' With no resolver, loading fetches no external DTDs or entities.
-        x.XmlResolver = Nothing
+        chartExXmlDocument.XmlResolver = Nothing
         Using stream As IO.Stream = openXmlPart.GetStream()
-            x.Load(stream)
+            chartExXmlDocument.Load(stream)
         End Using
         Dim list As New List(Of T)
-        Dim xmlNodeList = x.GetElementsByTagName(tagName)
+        Dim xmlNodeList = chartExXmlDocument.GetElementsByTagName(tagName)
 
         ' T needs a public constructor taking one String; each element is rebuilt from its outer
         ' XML.
-        Dim [cType] = GetType(T).GetConstructor(New List(Of Type)({GetType(String)}).ToArray())
+        Dim constructor = GetType(T).GetConstructor(New List(Of Type)({GetType(String)}).ToArray())
 
         For i = 0 To xmlNodeList.Count() - 1
             Dim xmlNode = xmlNodeList(i)
-            list.Add([cType].Invoke(New List(Of Object)({xmlNode.OuterXml}).ToArray()))
+            list.Add(constructor.Invoke(New List(Of Object)({xmlNode.OuterXml}).ToArray()))
         Next
 
         Return list
@@ -145,14 +143,12 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
             Throw New ArgumentNullException()
         End If
 
-        Dim x As New System.Xml.XmlDocument()
-        x.XmlResolver = Nothing
+        Dim chartExXmlDocument As New System.Xml.XmlDocument()
+        chartExXmlDocument.XmlResolver = Nothing
         Using stream As IO.Stream = openXmlPart.GetStream()
-            x.Load(stream)
+            chartExXmlDocument.Load(stream)
         End Using
-        Dim xmlNodeList = x.GetElementsByTagName(tagName)
-
-        Return xmlNodeList
+        Return chartExXmlDocument.GetElementsByTagName(tagName)
 
     End Function
 
@@ -239,12 +235,12 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
 
         For Each pair In workDictionary
 
-            ' The answer must hold every key the work holds, or tagname stays empty and the check
+            ' The answer must hold every key the work holds, or answerValue stays empty and the check
             ' fails. Keys found only in the answer are not checked.
-            Dim tagname As String = Nothing
-            answerDictionary.TryGetValue(pair.Key, tagname)
+            Dim answerValue As String = Nothing
+            answerDictionary.TryGetValue(pair.Key, answerValue)
 
-            If String.IsNullOrEmpty(tagname) Then
+            If String.IsNullOrEmpty(answerValue) Then
                 Return False
             End If
 
@@ -253,7 +249,7 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
             ' when both names have the same Text.
             Dim workDefinedName = WorkDocument.GetDefinedNames(workSheetIndex).FirstOrDefault(Function(d) d.Name.Value.Equals(pair.Value))
 
-            Dim answerDefinedName = AnswerDocument.GetDefinedNames(answerSheetIndex).FirstOrDefault(Function(d) d.Name.Value.Equals(tagname))
+            Dim answerDefinedName = AnswerDocument.GetDefinedNames(answerSheetIndex).FirstOrDefault(Function(d) d.Name.Value.Equals(answerValue))
 
             If workDefinedName Is Nothing OrElse Not answerDefinedName.Text.Equals(workDefinedName.Text) Then
                 Return False
