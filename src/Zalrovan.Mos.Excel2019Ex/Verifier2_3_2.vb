@@ -9,6 +9,25 @@ Public Class Verifier2_3_2
 
 	Private Const TargetSheetName As String = "アンケートデータ"
 
+	''' <summary>
+	''' 想定される日付の表示形式（mm/dd（aaa））
+	''' </summary>
+	Private Shared _expectedDateFormats As List(Of String)
+	''' <summary>
+	''' Filled on first read and then shared by every instance. Holds the one accepted date
+	''' format.
+	''' </summary>
+	Private Shadows ReadOnly Property ExpectedDateFormats() As List(Of String)
+		Get
+			If _expectedDateFormats Is Nothing Then
+				_expectedDateFormats = New List(Of String)
+				_expectedDateFormats.Add("mm/dd\ \(aaa\)")
+			End If
+			Return _expectedDateFormats
+		End Get
+	End Property
+
+
 	Protected Overrides Function VerifyInner() As Boolean
 
 		Dim workSheetIndex = WorkDocument.GetSheetIndex(TargetSheetName)

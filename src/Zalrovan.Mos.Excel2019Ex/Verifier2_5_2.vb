@@ -35,6 +35,11 @@ Public Class Verifier2_5_2
         End Get
     End Property
 
+    ''' <summary>
+    ''' 対象のセルのリスト
+    ''' </summary>
+    Private Shared _targetCells As List(Of String)
+
 #End Region
 
     ''' <summary>

@@ -27,6 +27,10 @@ Public Class Verifier4_2_2
             Return _targetSheetNames
         End Get
     End Property
+    ''' <summary>
+    ''' チェックすべきセル
+    ''' </summary>
+    Private Shared _targetCells As List(Of String)
 
     ''' <summary>
     ''' 検証実行⇒True

@@ -13,6 +13,10 @@ Public Class Verifier4_3_2
     ''' </summary>
     Private Const TargetSheetName As String = "申込人数集計"
     ''' <summary>
+    ''' 対象範囲
+    ''' </summary>
+    Private Const TargetArea As String = "B3:D7"
+    ''' <summary>
     ''' 統合シート名リスト
     ''' </summary>
     Private Shared ReadOnly Property ConsolidateSheetList As New List(Of String)(New String() {"銀座", "池袋", "秋葉原"})

@@ -31,6 +31,7 @@ Public Class Verifier4_5_3
     Private Const TagARun As String = "a:r"
 
     Private Const LayoutId As String = "layoutId"
+    Private Const GapWidth As String = "gapWidth"
 
     Protected Overrides Function VerifyInner() As Boolean
         Dim workIndex As Integer = WorkDocument.GetSheetIndex(Verifier4_5_3.TargetSheetName)

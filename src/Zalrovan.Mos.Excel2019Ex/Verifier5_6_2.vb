@@ -18,6 +18,7 @@ Public Class Verifier5_6_2 : Inherits AbstractSpreadsheetVerifier
     Private Const TagCxFormula = "cx:f"
     Private Const TagCxSeries = "cx:series"
     Private Const TagCxBinSize = "cx:binSize"
+    Private Const TagAParagraph = "a:p"
     Private Const TagARun = "a:r"
     Private Const LayoutId = "layoutId"
     Private Const Val = "val"
