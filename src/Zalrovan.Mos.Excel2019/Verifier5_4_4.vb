@@ -2,9 +2,7 @@ Imports System.Text
 Imports System.Xml
 Imports System.Reflection
 Imports DocumentFormat.OpenXml
-Imports Zalrovan.Mos.Assesment.Interfaces
 Imports Zalrovan.Mos.Mos2019.Core
-Imports Zalrovan.Mos.Mos2019.Core.Util
 Imports DocumentFormat.OpenXml.Spreadsheet
 Imports DocumentFormat.OpenXml.Drawing.Spreadsheet
 Imports DocumentFormat.OpenXml.Drawing

@@ -1,6 +1,4 @@
-Imports Zalrovan.Mos.Assesment.Interfaces
 Imports Zalrovan.Mos.Mos2019.Core
-Imports Zalrovan.Mos.Mos2019.Core.Util
 Imports DocumentFormat.OpenXml.Spreadsheet
 
 Public Class Verifier5_5_1

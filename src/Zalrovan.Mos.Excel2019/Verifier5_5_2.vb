@@ -1,8 +1,6 @@
 Imports DocumentFormat.OpenXml.Drawing
 Imports DocumentFormat.OpenXml.Drawing.Charts
-Imports Zalrovan.Mos.Assesment.Interfaces
 Imports Zalrovan.Mos.Mos2019.Core
-Imports Zalrovan.Mos.Mos2019.Core.Util
 
 Public Class Verifier5_5_2
 

@@ -1,7 +1,5 @@
 Imports DocumentFormat.OpenXml.Spreadsheet
-Imports Zalrovan.Mos.Assesment.Interfaces
 Imports Zalrovan.Mos.Mos2019.Core
-Imports Zalrovan.Mos.Mos2019.Core.Util
 Imports DocumentFormat.OpenXml.Packaging
 
 Public Class Verifier5_5_4
