@@ -1,5 +1,3 @@
-Imports System.Threading
-
 Imports Zalrovan.Mos.Mos2019.Core
 
 Public Class Main

@@ -1,5 +1,4 @@
 Imports Zalrovan.Mos.Mos2019.Core
-Imports DocumentFormat.OpenXml
 
 ''' <summary>
 ''' Passes only when every formula in G5:G62 matches the answer workbook's.

@@ -1,4 +1,3 @@
-Imports DocumentFormat.OpenXml.Spreadsheet
 Imports Zalrovan.Mos.Mos2019.Core
 
 ''' <summary>

@@ -1,5 +1,4 @@
 Imports Zalrovan.Mos.Mos2019.Core
-Imports DocumentFormat.OpenXml.Spreadsheet
 
 ''' <summary>
 ''' Passes when C4:C38 has an accepted time format and the answer's cell text, neighbouring cells at

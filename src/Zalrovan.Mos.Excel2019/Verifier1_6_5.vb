@@ -1,5 +1,3 @@
-Imports Zalrovan.Mos.Mos2019.Core.AbstractSpreadsheetVerifier
-Imports Zalrovan.Mos.Mos2019.Core.SpreadsheetDocument
 Imports DocumentFormat.OpenXml.Drawing
 Imports DocumentFormat.OpenXml.Drawing.Charts
 Imports Chart = DocumentFormat.OpenXml.Drawing.Charts.Chart

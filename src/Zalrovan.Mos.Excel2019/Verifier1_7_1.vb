@@ -1,4 +1,3 @@
-Imports Zalrovan.Mos.Mos2019.Core.AbstractSpreadsheetVerifier
 Imports Zalrovan.Mos.Mos2019.Core.SpreadsheetDocument
 Imports DocumentFormat.OpenXml.Spreadsheet
 

@@ -1,6 +1,3 @@
-Imports Zalrovan.Mos.Mos2019.Core.AbstractSpreadsheetVerifier
-Imports Zalrovan.Mos.Mos2019.Core.SpreadsheetDocument
-
 ''' <summary>
 ''' Text in A3:I89 of the sales record must match the model answer cell by cell.
 ''' </summary>

@@ -1,5 +1,4 @@
 Imports Zalrovan.Mos.Mos2019.Core
-Imports DocumentFormat.OpenXml.Spreadsheet
 
 ''' <summary>
 ''' Passes when the table spanning A2:B13 on the target sheet has the same table style as the model

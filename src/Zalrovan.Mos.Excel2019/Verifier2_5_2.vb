@@ -1,5 +1,4 @@
 Imports Zalrovan.Mos.Mos2019.Core
-Imports DocumentFormat.OpenXml.Spreadsheet
 ''' <summary>
 ''' Passes only when the invoice sheet's print orientation and paper size both match the model
 ''' answer. Orientation is checked first.

@@ -1,5 +1,4 @@
 Imports Zalrovan.Mos.Mos2019.Core
-Imports DocumentFormat.OpenXml.Spreadsheet
 
 ''' <summary>
 ''' Passes when cell F2 on the target sheet has no hyperlink. The answer workbook is not read.

@@ -1,5 +1,4 @@
 Imports Zalrovan.Mos.Mos2019.Core
-Imports DocumentFormat.OpenXml.Spreadsheet
 
 ''' <summary>
 ''' Compares the auto filter of the table spanning A4:I45 with the model answer's table.

@@ -1,5 +1,4 @@
 Imports Zalrovan.Mos.Mos2019.Core
-Imports DocumentFormat.OpenXml.Spreadsheet
 
 Public Class Verifier2_6_2
     Inherits AbstractSpreadsheetVerifier

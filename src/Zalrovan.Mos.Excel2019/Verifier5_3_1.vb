@@ -1,6 +1,4 @@
 Imports System.Collections.Generic
-Imports ClosedXML.Excel
-Imports DocumentFormat.OpenXml.Spreadsheet
 Imports Zalrovan.Mos.Mos2019.Core
 
 ''' <summary>

@@ -1,7 +1,5 @@
 Imports System
 Imports System.Collections.Generic
-Imports ClosedXML.Excel
-Imports DocumentFormat.OpenXml.Spreadsheet
 Imports Zalrovan.Mos.Mos2019.Core
 
 ''' <summary>

@@ -1,4 +1,3 @@
-Imports ClosedXML.Excel
 Imports X14 = DocumentFormat.OpenXml.Office2010.Excel
 Imports DocumentFormat.OpenXml.Spreadsheet
 Imports Zalrovan.Mos.Mos2019.Core

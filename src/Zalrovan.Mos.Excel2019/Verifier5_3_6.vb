@@ -1,5 +1,4 @@
 Imports System
-Imports ClosedXML.Excel
 Imports Zalrovan.Mos.Mos2019.Core
 
 ''' <summary>

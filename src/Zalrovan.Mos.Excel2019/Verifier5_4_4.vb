@@ -1,7 +1,6 @@
 Imports System.Text
 Imports System.Xml
 Imports System.Reflection
-Imports DocumentFormat.OpenXml
 Imports Zalrovan.Mos.Mos2019.Core
 Imports DocumentFormat.OpenXml.Spreadsheet
 Imports DocumentFormat.OpenXml.Drawing.Spreadsheet

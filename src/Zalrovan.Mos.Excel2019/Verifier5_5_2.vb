@@ -1,4 +1,3 @@
-Imports DocumentFormat.OpenXml.Drawing
 Imports DocumentFormat.OpenXml.Drawing.Charts
 Imports Zalrovan.Mos.Mos2019.Core
 

@@ -1,7 +1,5 @@
-Imports DocumentFormat.OpenXml
 Imports DocumentFormat.OpenXml.Drawing.Charts
 Imports Zalrovan.Mos.Mos2019.Core
-Imports DocumentFormat.OpenXml.Drawing
 
 Public Class Verifier5_5_3
 

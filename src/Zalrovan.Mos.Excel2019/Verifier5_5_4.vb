@@ -1,6 +1,5 @@
 Imports DocumentFormat.OpenXml.Spreadsheet
 Imports Zalrovan.Mos.Mos2019.Core
-Imports DocumentFormat.OpenXml.Packaging
 
 Public Class Verifier5_5_4
 
