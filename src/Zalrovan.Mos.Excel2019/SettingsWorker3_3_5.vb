@@ -34,8 +34,8 @@ Public Class SettingsWorker3_3_5
   Protected Overrides Sub BackupSettingsInner(mode As AbstractSettingsWorker.RestoreMode)
 
     'レジストリから現在の値を取得する
-    Dim registory = ExcelRegistry(Of Integer).ViewFixedFormat.GetRegistoryInfo
-    Dim currentValue = New Values With {.ViewFixedFormat = registory.Value}
+    Dim registryInfo = ExcelRegistry(Of Integer).ViewFixedFormat.GetRegistoryInfo
+    Dim currentValue = New Values With {.ViewFixedFormat = registryInfo.Value}
     ' User and Work backups are kept in separate shared fields, so one mode never overwrites the
     ' other's value. Only Work mode goes on to copy the exported files; User mode stops after
     ' recording the registry value.

@@ -23,10 +23,10 @@ Public Class SettingsWorker5_2_2
   Protected Overrides Sub BackupSettingsInner(mode As AbstractSettingsWorker.RestoreMode)
 
     'レジストリから現在の値を取得する
-    Dim registory = ExcelRegistry(Of Integer).AutoExpandListRange.GetRegistoryInfo
+    Dim registryInfo = ExcelRegistry(Of Integer).AutoExpandListRange.GetRegistoryInfo
     ' User and Work backups go to separate shared fields, so one mode never overwrites the
     ' other's saved value.
-    Dim currentValue = New Values With {.AutoExpandListRange = registory.Value}
+    Dim currentValue = New Values With {.AutoExpandListRange = registryInfo.Value}
     Select Case mode
       Case mode.User : _userValues = currentValue
       Case mode.Work : _workValues = currentValue

@@ -86,7 +86,7 @@ Public Class Verifier1_4_3
             Return False
         End If
 
-        If Not IsSameDataLables(workBarChart, answerBarChart) Then
+        If Not IsSameDataLabels(workBarChart, answerBarChart) Then
             Return False
         End If
 
@@ -108,7 +108,7 @@ Public Class Verifier1_4_3
         Return True
     End Function
 
-    Private Function IsSameDataLables(work As BarChart, answer As BarChart) As Boolean
+    Private Function IsSameDataLabels(work As BarChart, answer As BarChart) As Boolean
         Dim workDataLabels As DataLabels = work.Elements(Of DataLabels)().FirstOrDefault
         Dim answerDataLabels As DataLabels = answer.Elements(Of DataLabels)().FirstOrDefault
 

@@ -50,9 +50,9 @@ Public Class Verifier1_6_5
     ''' Compares the title of the first category axis in each plot area. Neither chart having such
     ''' an axis counts as a match.
     ''' </summary>
-    Private Function IsSameCategoryAxis(workChat As Chart, answerChart As Chart) As Boolean
+    Private Function IsSameCategoryAxis(workChart As Chart, answerChart As Chart) As Boolean
 
-        Dim workPlotArea As PlotArea = workChat.Descendants(Of PlotArea).FirstOrDefault
+        Dim workPlotArea As PlotArea = workChart.Descendants(Of PlotArea).FirstOrDefault
         Dim answerPlotArea As PlotArea = answerChart.Descendants(Of PlotArea).FirstOrDefault
 
         If workPlotArea Is Nothing OrElse answerPlotArea Is Nothing Then Return False
@@ -101,9 +101,9 @@ Public Class Verifier1_6_5
     ''' Applies the same rules as IsSameCategoryAxis to the first value axis. In a scatter chart
     ''' both axes are value axes, so only the first of them is checked.
     ''' </summary>
-    Private Function IsSameValueAxis(workChat As Chart, answerChart As Chart) As Boolean
+    Private Function IsSameValueAxis(workChart As Chart, answerChart As Chart) As Boolean
 
-        Dim workPlotArea As PlotArea = workChat.Descendants(Of PlotArea).FirstOrDefault
+        Dim workPlotArea As PlotArea = workChart.Descendants(Of PlotArea).FirstOrDefault
         Dim answerPlotArea As PlotArea = answerChart.Descendants(Of PlotArea).FirstOrDefault
 
         If workPlotArea Is Nothing OrElse answerPlotArea Is Nothing Then Return False

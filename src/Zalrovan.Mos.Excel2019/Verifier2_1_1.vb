@@ -45,8 +45,8 @@ Public Class Verifier2_1_1
         For Each columnLetter In BestFitColumns
             ' A best-fit flag accepts the column without comparing its width.
             If WorkDocument.IsBestFitColumn(workSheetIndex, columnLetter) Then Continue For
-            Dim nColunmNumber As Integer = GetColumnNumberFromLetter(columnLetter)
-            If IsSameColumnWidth(workSheetIndex, answerSheetIndex, nColunmNumber, 0.25) Then Continue For
+            Dim columnNumber As Integer = GetColumnNumberFromLetter(columnLetter)
+            If IsSameColumnWidth(workSheetIndex, answerSheetIndex, columnNumber, 0.25) Then Continue For
             Return False
         Next
 
@@ -63,8 +63,8 @@ Public Class Verifier2_1_1
             ' A best-fit flag on a column that should stay unchanged fails even when the width
             ' matches.
             If WorkDocument.IsBestFitColumn(workSheetIndex, columnLetter) Then Return False
-            Dim nColunmNumber As Integer = GetColumnNumberFromLetter(columnLetter)
-            If IsSameColumnWidth(workSheetIndex, answerSheetIndex, nColunmNumber, 0.25) Then Continue For
+            Dim columnNumber As Integer = GetColumnNumberFromLetter(columnLetter)
+            If IsSameColumnWidth(workSheetIndex, answerSheetIndex, columnNumber, 0.25) Then Continue For
             Return False
         Next
 

@@ -258,16 +258,16 @@ Public Class Verifier2_2_5
     ''' ノードの属性の全てがあっていればTrue
     ''' </summary>
     ''' <param name="workXml"></param>
-    ''' <param name="anserXml"></param>
+    ''' <param name="answerXml"></param>
     ''' <param name="TagName"></param>
     ''' <returns></returns>
-    Private Function IsSameNode(workXml As XmlDocument, anserXml As XmlDocument, TagName As String) As Boolean
+    Private Function IsSameNode(workXml As XmlDocument, answerXml As XmlDocument, TagName As String) As Boolean
 
 
         ' The tag is matched by qualified name, so the prefix must be exactly "cx:" or "a:". The
         ' same namespace under another prefix is not found.
         Dim WorkNodes = workXml.GetElementsByTagName(TagName)
-        Dim AnswerNodes = anserXml.GetElementsByTagName(TagName)
+        Dim AnswerNodes = answerXml.GetElementsByTagName(TagName)
 
         ''存在確認
         For i As Integer = 0 To AnswerNodes.Count - 1

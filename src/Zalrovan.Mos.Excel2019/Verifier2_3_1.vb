@@ -38,19 +38,19 @@ Public Class Verifier2_3_1
         ' failing row fails the task.
         For rowIndex As Integer = 4 To 23
             ''比較対象の数式をリストに追加する
-            Dim ExpectedFormularList As New List(Of String)
+            Dim ExpectedFormulaList As New List(Of String)
 
-            For Each ExpectedFormularBase In ExpectedFormulaBaseList
+            For Each ExpectedFormulaBase In ExpectedFormulaBaseList
                 ' With no arguments, Format returns each entry unchanged, because none of the
                 ' entries contains braces.
-                ExpectedFormularList.Add(String.Format(ExpectedFormularBase))
+                ExpectedFormulaList.Add(String.Format(ExpectedFormulaBase))
             Next
 
             ''セルの数式がすべての数式をリスト内で一致すればOK
-            If Not IsSameFormulaA1(workSheetIndex, rowIndex, SpreadsheetDocument.GetColumnNumberFromLetter("D"), answerSheetIndex, ExpectedFormularList) Then
+            If Not IsSameFormulaA1(workSheetIndex, rowIndex, SpreadsheetDocument.GetColumnNumberFromLetter("D"), answerSheetIndex, ExpectedFormulaList) Then
                 Return False
             End If
-            ExpectedFormularList.Clear()
+            ExpectedFormulaList.Clear()
         Next
         Return True
     End Function

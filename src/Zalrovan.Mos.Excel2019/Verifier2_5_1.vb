@@ -6,22 +6,22 @@ Public Class Verifier2_5_1
     ''' <summary>
     ''' Accepted forms of the F16 formula are the sum of F14 and F15 multiplied by E16.
     ''' </summary>
-    Private Shared _checkFomulaList As List(Of String)
+    Private Shared _checkFormulaList As List(Of String)
 
     '項目 計算結果=数式　請求額(税込) (税率×小計)…
-    Private Shared ReadOnly Property CheckFomulaList As List(Of String)
+    Private Shared ReadOnly Property CheckFormulaList As List(Of String)
 
         Get
-            If _checkFomulaList Is Nothing Then
-                _checkFomulaList = New List(Of String)
+            If _checkFormulaList Is Nothing Then
+                _checkFormulaList = New List(Of String)
                 ' The four entries cover both addition orders and both multiplication orders.
                 ' Other forms, such as F14*E16+F15*E16, are not listed.
-                _checkFomulaList.Add("(F14+F15)*E16")
-                _checkFomulaList.Add("(F15+F14)*E16")
-                _checkFomulaList.Add("E16*(F14+F15)")
-                _checkFomulaList.Add("E16*(F15+F14)")
+                _checkFormulaList.Add("(F14+F15)*E16")
+                _checkFormulaList.Add("(F15+F14)*E16")
+                _checkFormulaList.Add("E16*(F14+F15)")
+                _checkFormulaList.Add("E16*(F15+F14)")
             End If
-            Return _checkFomulaList
+            Return _checkFormulaList
         End Get
     End Property
 
@@ -32,7 +32,7 @@ Public Class Verifier2_5_1
         Dim sheetIndex As Integer = WorkDocument.GetSheetIndex(TargetSheetName)
         Dim answerSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
         ' Row 16, column F holds the invoice total.
-        If Not (IsSameFormulaA1(sheetIndex, 16, SpreadsheetDocument.GetColumnNumberFromLetter("F"), answerSheetIndex, CheckFomulaList)) Then
+        If Not (IsSameFormulaA1(sheetIndex, 16, SpreadsheetDocument.GetColumnNumberFromLetter("F"), answerSheetIndex, CheckFormulaList)) Then
             Return False
         End If
         Return True

@@ -13,8 +13,8 @@ Public Class Verifier3_1_2
     ''' RIGHT with the count omitted takes one character, the same as RIGHT(A{0},1), so both forms
     ''' are accepted.
     ''' </summary>
-    Private Const ExpectedFomula1 As String = "RIGHT(A{0},1)"
-    Private Const ExpectedFomula2 As String = "RIGHT(A{0})"
+    Private Const ExpectedFormula1 As String = "RIGHT(A{0},1)"
+    Private Const ExpectedFormula2 As String = "RIGHT(A{0})"
 
     ''' <summary>
     ''' Built once on first access and shared by all instances.
@@ -26,8 +26,8 @@ Public Class Verifier3_1_2
         Get
             If _expectedFormulaBaseList Is Nothing Then
                 _expectedFormulaBaseList = New List(Of String)
-                _expectedFormulaBaseList.Add(ExpectedFomula1)
-                _expectedFormulaBaseList.Add(ExpectedFomula2)
+                _expectedFormulaBaseList.Add(ExpectedFormula1)
+                _expectedFormulaBaseList.Add(ExpectedFormula2)
             End If
             Return _expectedFormulaBaseList
         End Get
