@@ -13,23 +13,23 @@ Public Class Verifier1_4_4
         Dim workSheetIndex As Integer = WorkDocument.GetSheetIndex(TargetSheetName)
         Dim answerSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
 
-        Dim workCategoryAxises = WorkDocument.GetCategoryAxises(workSheetIndex).FirstOrDefault()
-        Dim workValueAxises = WorkDocument.GetValueAxis(workSheetIndex).FirstOrDefault()
-        If workCategoryAxises Is Nothing OrElse workValueAxises Is Nothing Then
+        Dim workCategoryAxis = WorkDocument.GetCategoryAxises(workSheetIndex).FirstOrDefault()
+        Dim workValueAxis = WorkDocument.GetValueAxis(workSheetIndex).FirstOrDefault()
+        If workCategoryAxis Is Nothing OrElse workValueAxis Is Nothing Then
             Return False
         End If
 
-        Dim answerCategoryAxises = AnswerDocument.GetCategoryAxises(answerSheetIndex).FirstOrDefault()
-        Dim answerValueAxises = AnswerDocument.GetValueAxis(answerSheetIndex).FirstOrDefault()
+        Dim answerCategoryAxis = AnswerDocument.GetCategoryAxises(answerSheetIndex).FirstOrDefault()
+        Dim answerValueAxis = AnswerDocument.GetValueAxis(answerSheetIndex).FirstOrDefault()
 
 
         ' Scaling orientation sets whether categories run in normal or reversed order, so a
         ' reversed axis fails unless the answer's is reversed too.
-        If workCategoryAxises.Scaling.Orientation.Val.Value <> answerCategoryAxises.Scaling.Orientation.Val.Value Then
+        If workCategoryAxis.Scaling.Orientation.Val.Value <> answerCategoryAxis.Scaling.Orientation.Val.Value Then
             Return False
         End If
 
-        If workValueAxises.AxisPosition.Val.Value <> answerValueAxises.AxisPosition.Val.Value Then
+        If workValueAxis.AxisPosition.Val.Value <> answerValueAxis.AxisPosition.Val.Value Then
             Return False
         End If
 

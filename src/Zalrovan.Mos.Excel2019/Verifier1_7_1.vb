@@ -28,10 +28,10 @@ Public Class Verifier1_7_1
                     Return False
                 End If
 
-                Dim workBorder As CellStyle = WorkDocument.GetCellStyle(workSheetIndex, rowIndex, columnIndex)
-                Dim answerBorder As CellStyle = AnswerDocument.GetCellStyle(answerSheetIndex, rowIndex, columnIndex)
+                Dim workCellStyle As CellStyle = WorkDocument.GetCellStyle(workSheetIndex, rowIndex, columnIndex)
+                Dim answerCellStyle As CellStyle = AnswerDocument.GetCellStyle(answerSheetIndex, rowIndex, columnIndex)
 
-                If Not IsSameCellStyleFull(workBorder, answerBorder) Then Return False
+                If Not IsSameCellStyleFull(workCellStyle, answerCellStyle) Then Return False
 
             Next
         Next

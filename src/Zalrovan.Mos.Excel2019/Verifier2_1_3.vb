@@ -35,12 +35,12 @@ Public Class Verifier2_1_3
 
         ' Stays False unless a PrintPreviewAndPrint control has visible exactly "true". A later
         ' matching control overwrites an earlier result.
-        Dim SearchType As Boolean = False
+        Dim IsPrintPreviewAndPrintVisible As Boolean = False
         For Each e As XmlElement In root.GetElementsByTagName("mso:control")
             Dim IdQAttribute As String = e.GetAttribute("idQ") 'コマンドの識別子
             Select Case IdQAttribute
                 Case IdQPrintPreviewAndPrint
-                    SearchType = "true".Equals(e.GetAttribute("visible"))
+                    IsPrintPreviewAndPrintVisible = "true".Equals(e.GetAttribute("visible"))
                 Case idQFilePrintMenu
                     ' Any FilePrintMenu control marked visible "true" fails at once, whatever the
                     ' PrintPreviewAndPrint entry says.
@@ -48,7 +48,7 @@ Public Class Verifier2_1_3
                 Case Else
             End Select
         Next
-        Return SearchType
+        Return IsPrintPreviewAndPrintVisible
     End Function
 
     ''' <summary>

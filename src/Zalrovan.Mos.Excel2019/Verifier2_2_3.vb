@@ -36,15 +36,15 @@ Public Class Verifier2_2_3
         ' Covers A14:D18 column by column, 4 columns × 5 rows = 20 cells. For each cell, the full
         ' style and the resolved font must both match.
         For targetColumnNum As Integer = startColumnNumber To endColumnNumber
-            For startRowNum As Integer = 14 To 18
-                Dim workCellStyleWide As CellStyle = WorkDocument.GetCellStyle(workSheetIndex, startRowNum, targetColumnNum)
-                Dim answerCellStyleWide As CellStyle = AnswerDocument.GetCellStyle(answerSheetIndex, startRowNum, targetColumnNum)
+            For targetRowNum As Integer = 14 To 18
+                Dim workCellStyleWide As CellStyle = WorkDocument.GetCellStyle(workSheetIndex, targetRowNum, targetColumnNum)
+                Dim answerCellStyleWide As CellStyle = AnswerDocument.GetCellStyle(answerSheetIndex, targetRowNum, targetColumnNum)
                 ''フォントを含めた書式のチェック
                 If Not IsSameCellStyleFull(workCellStyleWide, answerCellStyleWide) Then
                     Return False
                 End If
-                Dim workFont As Font = WorkDocument.GetCellFont(workSheetIndex, startRowNum, targetColumnNum)
-                Dim answerFont As Font = AnswerDocument.GetCellFont(answerSheetIndex, startRowNum, targetColumnNum)
+                Dim workFont As Font = WorkDocument.GetCellFont(workSheetIndex, targetRowNum, targetColumnNum)
+                Dim answerFont As Font = AnswerDocument.GetCellFont(answerSheetIndex, targetRowNum, targetColumnNum)
                 If Not IsSameFont(workFont, answerFont) Then
                     Return False
                 End If

@@ -42,9 +42,9 @@ Public Class Verifier2_4_2
         If (sheetIndex < 0) Then Return False
 
         'セル確認
-        For Each look As String In CheckColumnList
+        For Each columnLetter As String In CheckColumnList
             For rowIndex As Integer = 1 To 3
-                If Not IsSameString(sheetIndex, answerSheetIndex, rowIndex, look) Then
+                If Not IsSameString(sheetIndex, answerSheetIndex, rowIndex, columnLetter) Then
                     Return False
                 End If
             Next

@@ -25,7 +25,7 @@ Public Class Verifier2_4_4
             Return False
         End If
         Dim workRadarChart As DocumentFormat.OpenXml.Drawing.Charts.RadarChart = workPlotArea.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.RadarChart).FirstOrDefault
-        Dim workSerListList As List(Of DocumentFormat.OpenXml.Drawing.Charts.RadarChartSeries) = workRadarChart.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.RadarChartSeries).ToList
+        Dim workSeriesList As List(Of DocumentFormat.OpenXml.Drawing.Charts.RadarChartSeries) = workRadarChart.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.RadarChartSeries).ToList
 
         '解答：レーダーチャートを含むプロットエリア
         Dim answerPlotAreas As List(Of DocumentFormat.OpenXml.Drawing.Charts.PlotArea) = AnswerDocument.GetPlotAreas(answerSheetIndex)
@@ -35,16 +35,16 @@ Public Class Verifier2_4_4
         End If
 
         Dim answerRadarChart As DocumentFormat.OpenXml.Drawing.Charts.RadarChart = answerPlotArea.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.RadarChart).FirstOrDefault
-        Dim answerSerListList As List(Of DocumentFormat.OpenXml.Drawing.Charts.RadarChartSeries) = answerRadarChart.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.RadarChartSeries).ToList
+        Dim answerSeriesList As List(Of DocumentFormat.OpenXml.Drawing.Charts.RadarChartSeries) = answerRadarChart.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.RadarChartSeries).ToList
 
         'データ系列数
-        If workSerListList.Count <> answerSerListList.Count Then
+        If workSeriesList.Count <> answerSeriesList.Count Then
             Return False
         End If
 
-        For i As Integer = 0 To workSerListList.Count - 1
-            Dim workSeriesItem As DocumentFormat.OpenXml.Drawing.Charts.RadarChartSeries = workSerListList(i)
-            Dim answerSeriesItem As DocumentFormat.OpenXml.Drawing.Charts.RadarChartSeries = answerSerListList(i)
+        For i As Integer = 0 To workSeriesList.Count - 1
+            Dim workSeriesItem As DocumentFormat.OpenXml.Drawing.Charts.RadarChartSeries = workSeriesList(i)
+            Dim answerSeriesItem As DocumentFormat.OpenXml.Drawing.Charts.RadarChartSeries = answerSeriesList(i)
             '系列名
             If workSeriesItem.SeriesText.StringReference.Formula.InnerText <> answerSeriesItem.SeriesText.StringReference.Formula.InnerText Then
                 Return False

@@ -64,9 +64,9 @@ Public Class Verifier2_7_4
         Next
 
         'テーブルのチェック
-        Dim ws As DocumentFormat.OpenXml.Spreadsheet.Table = WorkDocument.GetTable(workTargetSheetIndex, TargetTableName)
+        Dim workTable As DocumentFormat.OpenXml.Spreadsheet.Table = WorkDocument.GetTable(workTargetSheetIndex, TargetTableName)
         ' The check fails if the table テーブル1 still exists on the work sheet.
-        If ws IsNot Nothing Then
+        If workTable IsNot Nothing Then
             Return False
         End If
 

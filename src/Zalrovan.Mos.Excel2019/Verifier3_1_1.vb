@@ -50,15 +50,15 @@ Public Class Verifier3_1_1
         ' own row.
         For index As Integer = 5 To 48
 
-            Dim workCellValueList As New List(Of String)
+            Dim expectedFormulaList As New List(Of String)
             For Each expectedFormulaBase In ExpectedFormulaBaseList
                 Dim expectedFormula As String = String.Format(expectedFormulaBase, index)
-                workCellValueList.Add(expectedFormula)
+                expectedFormulaList.Add(expectedFormula)
             Next
 
             'セルの値を検証する
-            If Not IsSameFormulaA1(workTargetSheetIndex, index, "F", answerTargetSheetIndex, workCellValueList) Then Return False
-            workCellValueList.Clear()
+            If Not IsSameFormulaA1(workTargetSheetIndex, index, "F", answerTargetSheetIndex, expectedFormulaList) Then Return False
+            expectedFormulaList.Clear()
         Next
 
         'フッターのチェック

@@ -45,16 +45,16 @@ Public Class Verifier3_1_2
         ' and RIGHT(A7).
         For index As Integer = 5 To 48
 
-            Dim workCellValueList As New List(Of String)
+            Dim expectedFormulaList As New List(Of String)
             For Each expectedFormulaBase In ExpectedFormulaBaseList
                 Dim expectedFormula As String = String.Format(expectedFormulaBase, index)
-                workCellValueList.Add(expectedFormula)
+                expectedFormulaList.Add(expectedFormula)
             Next
 
             'セルの値を検証する
             If Not IsSameFormulaA1(workTargetSheetIndex, index,
                                    SpreadsheetDocument.GetColumnNumberFromLetter("L"),
-                                   answerTargetSheetIndex, workCellValueList) Then Return False
+                                   answerTargetSheetIndex, expectedFormulaList) Then Return False
         Next
 
         'フッターのチェック

@@ -11,8 +11,8 @@ Public Class Verifier4_7_2
     Private Const TargetSheetName As String = "ランキング分析"
     Private Const TargetAddress As String = "A2:L16"
 
-    Private Const BasicTraining As String = "宿泊施設名"
-    Private Const AppliedTraining As String = "総合点"
+    Private Const FacilityNameColumnName As String = "宿泊施設名"
+    Private Const TotalScoreColumnName As String = "総合点"
 
     Protected Overrides Function VerifyInner() As Boolean
 
@@ -93,7 +93,7 @@ Public Class Verifier4_7_2
             If Not IsSameVal_OpenXmlSimpleType(column.TotalsRowFunction, workColumn?.TotalsRowFunction, Nothing) Then
 
                 '対象列で数値の個数の場合はOKとする。
-                If workColumn.Name.Value.Equals(BasicTraining) OrElse workColumn.Name.Value.Equals(AppliedTraining) Then
+                If workColumn.Name.Value.Equals(FacilityNameColumnName) OrElse workColumn.Name.Value.Equals(TotalScoreColumnName) Then
                     ' For the two named columns, a function that differs from the answer is
                     ' still accepted if it is CountNumbers. Every other column must match
                     ' exactly.

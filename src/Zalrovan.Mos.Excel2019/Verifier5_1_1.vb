@@ -93,8 +93,8 @@ Public Class Verifier5_1_1
         End If
 
         'パーセント表示設定の判定
-        Dim workDifferentialFormat As Stylesheet = WorkDocument.GetStyleSheet
-        Dim answerDifferentialFormat As Stylesheet = AnswerDocument.GetStyleSheet
+        Dim workStyleSheet As Stylesheet = WorkDocument.GetStyleSheet
+        Dim answerStyleSheet As Stylesheet = AnswerDocument.GetStyleSheet
 
         'ユーザー定義表示形式を設定している列の判定
         If workColumn.DataCellStyle Is Nothing OrElse Not workColumn.DataCellStyle.Value.Equals(answerColumn.DataCellStyle?.Value) Then
@@ -106,7 +106,7 @@ Public Class Verifier5_1_1
             Dim formatId As UInt32 = workColumn.DataFormatId
 
             '定義判定
-            Dim formats = workDifferentialFormat.DifferentialFormats.Elements(Of DifferentialFormat)()
+            Dim formats = workStyleSheet.DifferentialFormats.Elements(Of DifferentialFormat)()
             ' Reached when the learner's cell style is missing or differs from the answer's.
             ' DataFormatId is then used as a zero-based index into the differential formats,
             ' and that format's code must be an accepted percent format.
@@ -126,7 +126,7 @@ Public Class Verifier5_1_1
             Dim formatId As UInt32 = workColumn.DataFormatId
 
             '定義判定
-            Dim formats = workDifferentialFormat.DifferentialFormats.Elements(Of DifferentialFormat)()
+            Dim formats = workStyleSheet.DifferentialFormats.Elements(Of DifferentialFormat)()
             ' Reached only when the cell style equals the answer's. A direct differential
             ' format on top of it must still be a one-decimal percent. With a matching style
             ' and no DataFormatId, the format check passes.

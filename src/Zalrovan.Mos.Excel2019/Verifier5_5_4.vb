@@ -29,26 +29,26 @@ Public Class Verifier5_5_4
     ''' chartsheet is expected to have a HeaderFooter element.
     ''' </summary>
     Protected Function IsSameHeaderFooterForChartSheet(workChartSheet As Chartsheet, answerChartSheet As Chartsheet) As Boolean
-        ' workFooter and answerFooter hold the whole HeaderFooter element, header included.
-        Dim workFooter As HeaderFooter = workChartSheet.Descendants(Of HeaderFooter)().FirstOrDefault()
-        Dim answerFooter As HeaderFooter = answerChartSheet.Descendants(Of HeaderFooter)().FirstOrDefault()
+        ' workHeaderFooter and answerHeaderFooter hold the whole HeaderFooter element, header included.
+        Dim workHeaderFooter As HeaderFooter = workChartSheet.Descendants(Of HeaderFooter)().FirstOrDefault()
+        Dim answerHeaderFooter As HeaderFooter = answerChartSheet.Descendants(Of HeaderFooter)().FirstOrDefault()
 
-        If workFooter Is Nothing Then Return False
+        If workHeaderFooter Is Nothing Then Return False
 
-        If answerFooter.OddHeader IsNot Nothing AndAlso workFooter.OddHeader Is Nothing Then
+        If answerHeaderFooter.OddHeader IsNot Nothing AndAlso workHeaderFooter.OddHeader Is Nothing Then
             Return False
-        ElseIf answerFooter.OddHeader Is Nothing AndAlso workFooter.OddHeader IsNot Nothing Then
+        ElseIf answerHeaderFooter.OddHeader Is Nothing AndAlso workHeaderFooter.OddHeader IsNot Nothing Then
             Return False
-        ElseIf (answerFooter.OddHeader IsNot Nothing AndAlso workFooter.OddHeader IsNot Nothing) Then
-            If Not answerFooter.OddHeader.Text.Equals(workFooter.OddHeader.Text) Then Return False
+        ElseIf (answerHeaderFooter.OddHeader IsNot Nothing AndAlso workHeaderFooter.OddHeader IsNot Nothing) Then
+            If Not answerHeaderFooter.OddHeader.Text.Equals(workHeaderFooter.OddHeader.Text) Then Return False
         End If
 
-        If answerFooter.OddFooter IsNot Nothing AndAlso workFooter.OddFooter Is Nothing Then
+        If answerHeaderFooter.OddFooter IsNot Nothing AndAlso workHeaderFooter.OddFooter Is Nothing Then
             Return False
-        ElseIf answerFooter.OddFooter Is Nothing AndAlso workFooter.OddFooter IsNot Nothing Then
+        ElseIf answerHeaderFooter.OddFooter Is Nothing AndAlso workHeaderFooter.OddFooter IsNot Nothing Then
             Return False
-        ElseIf (answerFooter.OddFooter IsNot Nothing AndAlso workFooter.OddFooter IsNot Nothing) Then
-            If Not answerFooter.OddFooter.Text.Equals(workFooter.OddFooter.Text) Then Return False
+        ElseIf (answerHeaderFooter.OddFooter IsNot Nothing AndAlso workHeaderFooter.OddFooter IsNot Nothing) Then
+            If Not answerHeaderFooter.OddFooter.Text.Equals(workHeaderFooter.OddFooter.Text) Then Return False
         End If
 
         Return True
