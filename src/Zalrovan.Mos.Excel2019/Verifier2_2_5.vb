@@ -228,18 +228,18 @@ Public Class Verifier2_2_5
         End If
 
         ''cx:series
-        Dim WorkChartData = workxml.GetElementsByTagName("cx:series")
-        Dim AnswerChartData = answerxml.GetElementsByTagName("cx:series")
+        Dim WorkSeriesNodes = workxml.GetElementsByTagName("cx:series")
+        Dim AnswerSeriesNodes = answerxml.GetElementsByTagName("cx:series")
 
-        If WorkChartData.Count <> AnswerChartData.Count Then
+        If WorkSeriesNodes.Count <> AnswerSeriesNodes.Count Then
             Return False
         End If
 
-        For i As Integer = 0 To WorkChartData.Count - 1
-            Dim workChartData2 = WorkChartData.Item(i)
-            Dim answerChartData2 = AnswerChartData.Item(i)
-            Dim workLayoutId = workChartData2.Attributes.ItemOf(LayoutId)
-            If workLayoutId Is Nothing OrElse workLayoutId.Value.Equals(answerChartData2.Attributes.ItemOf(LayoutId).Value) = False Then
+        For i As Integer = 0 To WorkSeriesNodes.Count - 1
+            Dim workSeriesNode = WorkSeriesNodes.Item(i)
+            Dim answerSeriesNode = AnswerSeriesNodes.Item(i)
+            Dim workLayoutId = workSeriesNode.Attributes.ItemOf(LayoutId)
+            If workLayoutId Is Nothing OrElse workLayoutId.Value.Equals(answerSeriesNode.Attributes.ItemOf(LayoutId).Value) = False Then
                 Return False
             End If
         Next

@@ -69,8 +69,8 @@ Public Class Verifier5_2_3
         ' A4:G79の範囲のテーブルがない場合にはA4:H79が作成されていないかを確認するために
         ' 再度取得する
         If workTable Is Nothing Then
-            Dim workTables3 As List(Of Table) = WorkDocument.GetTables(workSheetIndex)
-            workTable = workTables3.FirstOrDefault(Function(t) t.Reference.Value.Equals(PracticeTargetAddress))
+            Dim workTablesAgain As List(Of Table) = WorkDocument.GetTables(workSheetIndex)
+            workTable = workTablesAgain.FirstOrDefault(Function(t) t.Reference.Value.Equals(PracticeTargetAddress))
         End If
 
         Dim answerTables As List(Of Table) = AnswerDocument.GetTables(answerSheetIndex)

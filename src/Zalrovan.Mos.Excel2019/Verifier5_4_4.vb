@@ -121,8 +121,8 @@ Public Class Verifier5_4_4
     ''' 8.
     ''' </summary>
     Protected Function IsSettingCellFromRight(target As TwoCellAnchor, row As Integer, columnLetter As String, allowCenterColOffset As Integer, allowCenterRowOffset As Integer) As Boolean
-        Dim _row As Integer = row - 1
-        Dim _column As Integer = Zalrovan.Mos.Mos2019.Core.SpreadsheetDocument.GetColumnNumberFromLetter(columnLetter) - 1
+        Dim targetRowId As Integer = row - 1
+        Dim targetColumnId As Integer = Zalrovan.Mos.Mos2019.Core.SpreadsheetDocument.GetColumnNumberFromLetter(columnLetter) - 1
 
         ' CInt throws if a marker element holds non-numeric text.
         Dim rowId As Integer = CInt(target.FromMarker.RowId.InnerText)
@@ -132,14 +132,14 @@ Public Class Verifier5_4_4
 
         ' A start in or right of the target column passes. One column to the left passes only with
         ' an offset below allowCenterColOffset, and anything further left fails.
-        If colId < _column Then
-            If colId < _column - 1 OrElse colOffset >= allowCenterColOffset Then Return False
+        If colId < targetColumnId Then
+            If colId < targetColumnId - 1 OrElse colOffset >= allowCenterColOffset Then Return False
         End If
 
         ' A start in or above the target row passes. One row below passes only with an offset below
         ' allowCenterRowOffset, and anything further down fails.
-        If rowId > _row Then
-            If rowId > _row + 1 OrElse rowOffset >= allowCenterRowOffset Then Return False
+        If rowId > targetRowId Then
+            If rowId > targetRowId + 1 OrElse rowOffset >= allowCenterRowOffset Then Return False
         End If
 
         Return True
@@ -160,12 +160,12 @@ Public Class Verifier5_4_4
         End Using
         Dim result As New List(Of T)
         Dim xmlNodeList As XmlNodeList = xmlDoc.GetElementsByTagName(tagName)
-        Dim r As ConstructorInfo = GetType(T).GetConstructor(New List(Of Type) From {
+        Dim constructor As ConstructorInfo = GetType(T).GetConstructor(New List(Of Type) From {
                                                                         GetType(String)
                                                                    }.ToArray())
         For index As Integer = 0 To xmlNodeList.Count - 1
             Dim xmlNode As XmlNode = xmlNodeList(index)
-            result.Add(r.Invoke(New List(Of Object) From {
+            result.Add(constructor.Invoke(New List(Of Object) From {
             xmlNode.OuterXml
             }.ToArray()))
 
