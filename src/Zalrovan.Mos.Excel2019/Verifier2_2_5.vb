@@ -33,7 +33,6 @@ Public Class Verifier2_2_5
     ''' </summary>
     Protected Overrides Function VerifyInner() As Boolean
         Dim work = WorkDocument.GetSheetIndex(TargetSheetName)
-        Dim answer = AnswerDocument.GetSheetIndex(TargetSheetName)
 
         ''シート存在チェック
         If work < 0 Then
@@ -68,7 +67,6 @@ Public Class Verifier2_2_5
     ''' </summary>
     Protected Overrides Function VerifyRealInner() As Boolean
         Dim work = WorkDocument.GetSheetIndex(TargetSheetName)
-        Dim answer = AnswerDocument.GetSheetIndex(TargetSheetName)
 
         ''シート存在チェック
         If work < 0 Then
@@ -123,9 +121,6 @@ Public Class Verifier2_2_5
     ''' </summary>
     Private Function IsSameChartEx(workxml As XmlDocument, answerxml As XmlDocument) As Boolean
 
-
-        Dim workNode As XmlNodeList = workxml.GetElementsByTagName("cx:chartData")
-        Dim answerNode = answerxml.GetElementsByTagName("cx:chartData")
 
         ''cx:strDim
         If Not IsSameNode(workxml, answerxml, "cx:strDim") Then

@@ -94,7 +94,6 @@ Public Class Verifier5_1_1
 
         'パーセント表示設定の判定
         Dim workStyleSheet As Stylesheet = WorkDocument.GetStyleSheet
-        Dim answerStyleSheet As Stylesheet = AnswerDocument.GetStyleSheet
 
         'ユーザー定義表示形式を設定している列の判定
         If workColumn.DataCellStyle Is Nothing OrElse Not workColumn.DataCellStyle.Value.Equals(answerColumn.DataCellStyle?.Value) Then

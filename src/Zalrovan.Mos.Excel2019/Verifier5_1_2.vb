@@ -67,9 +67,6 @@ Public Class Verifier5_1_2
             Return False
         End If
 
-        Dim workTableStyle As TableStyleInfo = workTable.TableStyleInfo
-        Dim answerTableStyle As TableStyleInfo = answerTable.TableStyleInfo
-
         '集計行の行数を設定しているか
         If Not IsSameVal_OpenXmlSimpleType(answerTable.TotalsRowShown, workTable.TotalsRowShown, Nothing) Then
             Return False

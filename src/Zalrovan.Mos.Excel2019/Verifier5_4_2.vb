@@ -15,7 +15,6 @@ Public Class Verifier5_4_2
     ''' </summary>
     Protected Overrides Function VerifyInner() As Boolean
         Dim workSheetIndex = WorkDocument.GetSheetIndex(TargetSheetName)
-        Dim answerSheetIndex = AnswerDocument.GetSheetIndex(TargetSheetName)
 
         ' Every cell in A3:B10, 8 rows by 2 columns, is compared as text with the answer workbook;
         ' the first difference fails.
