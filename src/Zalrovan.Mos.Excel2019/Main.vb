@@ -90,8 +90,7 @@ Public Class Main
     ' path was saved.
     If key.Equals("ResultDatSavePath") Then
       If Not String.IsNullOrWhiteSpace(setting.ResultDatSavePath) Then
-        Dim tempDirInfo = New IO.DirectoryInfo(setting.ResultDatSavePath)
-        FileUtility.MoveResultData(tempDirInfo, New IO.DirectoryInfo(value))
+        FileUtility.MoveResultData(New IO.DirectoryInfo(setting.ResultDatSavePath), New IO.DirectoryInfo(value))
       End If
     End If
     ' The key must name an existing setting for this assignment to work.

@@ -178,8 +178,7 @@ Public Class Verifier5_4_4
         Using stream As IO.Stream = openXmlPart.GetStream()
             xmlDoc.Load(stream)
         End Using
-        Dim xmlNodeList As XmlNodeList = xmlDoc.GetElementsByTagName(tagName)
-        Return xmlNodeList
+        Return xmlDoc.GetElementsByTagName(tagName)
     End Function
 
     ''' <summary>
