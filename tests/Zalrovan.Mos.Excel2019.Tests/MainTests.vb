@@ -11,7 +11,7 @@ Public Class MainTests
     Dim settings = Global.Zalrovan.Mos.Excel2019.My.MySettings.Default
     settings.ResultDatSavePath = oldDir.FullName
 
-    ' 本体の Main が登録するのと同じ、002 の Main.SettingsChanged を受け手にする
+    ' 本体の Main が登録するのと同じ、Zalrovan.Mos.Excel2019 の Main.SettingsChanged を受け手にする
     Dim method = GetType(Global.Zalrovan.Mos.Excel2019.Main).GetMethod("SettingsChanged", BindingFlags.NonPublic Or BindingFlags.Static)
     Dim handler = DirectCast([Delegate].CreateDelegate(GetType(SettingUtility.ValueChangedEventHandler), method), SettingUtility.ValueChangedEventHandler)
     AddHandler SettingUtility.Instance.ValueChanged, handler
