@@ -1,4 +1,3 @@
-Imports DocumentFormat.OpenXml.Spreadsheet
 Imports Zalrovan.Mos.Mos2019.Core
 Imports System.Xml
 Imports System.IO.Compression
@@ -34,7 +33,6 @@ Public Class Verifier2_2_5
     ''' </summary>
     Protected Overrides Function VerifyInner() As Boolean
         Dim work = WorkDocument.GetSheetIndex(TargetSheetName)
-        Dim answer = AnswerDocument.GetSheetIndex(TargetSheetName)
 
         ''シート存在チェック
         If work < 0 Then
@@ -69,7 +67,6 @@ Public Class Verifier2_2_5
     ''' </summary>
     Protected Overrides Function VerifyRealInner() As Boolean
         Dim work = WorkDocument.GetSheetIndex(TargetSheetName)
-        Dim answer = AnswerDocument.GetSheetIndex(TargetSheetName)
 
         ''シート存在チェック
         If work < 0 Then
@@ -124,9 +121,6 @@ Public Class Verifier2_2_5
     ''' </summary>
     Private Function IsSameChartEx(workxml As XmlDocument, answerxml As XmlDocument) As Boolean
 
-
-        Dim workNode As XmlNodeList = workxml.GetElementsByTagName("cx:chartData")
-        Dim answerNode = answerxml.GetElementsByTagName("cx:chartData")
 
         ''cx:strDim
         If Not IsSameNode(workxml, answerxml, "cx:strDim") Then
@@ -229,18 +223,18 @@ Public Class Verifier2_2_5
         End If
 
         ''cx:series
-        Dim WorkChartData = workxml.GetElementsByTagName("cx:series")
-        Dim AnswerChartData = answerxml.GetElementsByTagName("cx:series")
+        Dim WorkSeriesNodes = workxml.GetElementsByTagName("cx:series")
+        Dim AnswerSeriesNodes = answerxml.GetElementsByTagName("cx:series")
 
-        If WorkChartData.Count <> AnswerChartData.Count Then
+        If WorkSeriesNodes.Count <> AnswerSeriesNodes.Count Then
             Return False
         End If
 
-        For i As Integer = 0 To WorkChartData.Count - 1
-            Dim workChartData2 = WorkChartData.Item(i)
-            Dim answerChartData2 = AnswerChartData.Item(i)
-            Dim workLayoutId = workChartData2.Attributes.ItemOf(LayoutId)
-            If workLayoutId Is Nothing OrElse workLayoutId.Value.Equals(answerChartData2.Attributes.ItemOf(LayoutId).Value) = False Then
+        For i As Integer = 0 To WorkSeriesNodes.Count - 1
+            Dim workSeriesNode = WorkSeriesNodes.Item(i)
+            Dim answerSeriesNode = AnswerSeriesNodes.Item(i)
+            Dim workLayoutId = workSeriesNode.Attributes.ItemOf(LayoutId)
+            If workLayoutId Is Nothing OrElse workLayoutId.Value.Equals(answerSeriesNode.Attributes.ItemOf(LayoutId).Value) = False Then
                 Return False
             End If
         Next
@@ -259,16 +253,16 @@ Public Class Verifier2_2_5
     ''' ノードの属性の全てがあっていればTrue
     ''' </summary>
     ''' <param name="workXml"></param>
-    ''' <param name="anserXml"></param>
+    ''' <param name="answerXml"></param>
     ''' <param name="TagName"></param>
     ''' <returns></returns>
-    Private Function IsSameNode(workXml As XmlDocument, anserXml As XmlDocument, TagName As String) As Boolean
+    Private Function IsSameNode(workXml As XmlDocument, answerXml As XmlDocument, TagName As String) As Boolean
 
 
         ' The tag is matched by qualified name, so the prefix must be exactly "cx:" or "a:". The
         ' same namespace under another prefix is not found.
         Dim WorkNodes = workXml.GetElementsByTagName(TagName)
-        Dim AnswerNodes = anserXml.GetElementsByTagName(TagName)
+        Dim AnswerNodes = answerXml.GetElementsByTagName(TagName)
 
         ''存在確認
         For i As Integer = 0 To AnswerNodes.Count - 1

@@ -1,5 +1,4 @@
 Imports Zalrovan.Mos.Mos2019.Core
-Imports DocumentFormat.OpenXml.Spreadsheet
 
 
 '+++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
@@ -14,8 +13,8 @@ Public Class Verifier3_1_2
     ''' RIGHT with the count omitted takes one character, the same as RIGHT(A{0},1), so both forms
     ''' are accepted.
     ''' </summary>
-    Private Const ExpectedFomula1 As String = "RIGHT(A{0},1)"
-    Private Const ExpectedFomula2 As String = "RIGHT(A{0})"
+    Private Const ExpectedFormula1 As String = "RIGHT(A{0},1)"
+    Private Const ExpectedFormula2 As String = "RIGHT(A{0})"
 
     ''' <summary>
     ''' Built once on first access and shared by all instances.
@@ -27,8 +26,8 @@ Public Class Verifier3_1_2
         Get
             If _expectedFormulaBaseList Is Nothing Then
                 _expectedFormulaBaseList = New List(Of String)
-                _expectedFormulaBaseList.Add(ExpectedFomula1)
-                _expectedFormulaBaseList.Add(ExpectedFomula2)
+                _expectedFormulaBaseList.Add(ExpectedFormula1)
+                _expectedFormulaBaseList.Add(ExpectedFormula2)
             End If
             Return _expectedFormulaBaseList
         End Get
@@ -46,16 +45,16 @@ Public Class Verifier3_1_2
         ' and RIGHT(A7).
         For index As Integer = 5 To 48
 
-            Dim workCellValueList As New List(Of String)
+            Dim expectedFormulaList As New List(Of String)
             For Each expectedFormulaBase In ExpectedFormulaBaseList
                 Dim expectedFormula As String = String.Format(expectedFormulaBase, index)
-                workCellValueList.Add(expectedFormula)
+                expectedFormulaList.Add(expectedFormula)
             Next
 
             'セルの値を検証する
             If Not IsSameFormulaA1(workTargetSheetIndex, index,
                                    SpreadsheetDocument.GetColumnNumberFromLetter("L"),
-                                   answerTargetSheetIndex, workCellValueList) Then Return False
+                                   answerTargetSheetIndex, expectedFormulaList) Then Return False
         Next
 
         'フッターのチェック

@@ -11,8 +11,8 @@ Public Class Verifier4_7_2
     Private Const TargetSheetName As String = "ランキング分析"
     Private Const TargetAddress As String = "A2:L16"
 
-    Private Const BasicTraining As String = "宿泊施設名"
-    Private Const AppliedTraining As String = "総合点"
+    Private Const FacilityNameColumnName As String = "宿泊施設名"
+    Private Const TotalScoreColumnName As String = "総合点"
 
     Protected Overrides Function VerifyInner() As Boolean
 
@@ -50,9 +50,6 @@ Public Class Verifier4_7_2
         If workTable Is Nothing Then
             Return False
         End If
-
-        Dim workTableStyle As TableStyleInfo = workTable.TableStyleInfo
-        Dim answerTableStyle As TableStyleInfo = answerTable.TableStyleInfo
 
         '集計行の行数を設定しているか
         If Not IsSameVal_OpenXmlSimpleType(answerTable.TotalsRowShown, workTable.TotalsRowShown, Nothing) Then
@@ -93,7 +90,7 @@ Public Class Verifier4_7_2
             If Not IsSameVal_OpenXmlSimpleType(column.TotalsRowFunction, workColumn?.TotalsRowFunction, Nothing) Then
 
                 '対象列で数値の個数の場合はOKとする。
-                If workColumn.Name.Value.Equals(BasicTraining) OrElse workColumn.Name.Value.Equals(AppliedTraining) Then
+                If workColumn.Name.Value.Equals(FacilityNameColumnName) OrElse workColumn.Name.Value.Equals(TotalScoreColumnName) Then
                     ' For the two named columns, a function that differs from the answer is
                     ' still accepted if it is CountNumbers. Every other column must match
                     ' exactly.

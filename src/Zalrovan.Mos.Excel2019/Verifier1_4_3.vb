@@ -8,8 +8,6 @@ Public Class Verifier1_4_3
 
     Private Const TargetSheetName As String = "売上数集計"
 
-    Private Const TargetChartTitle As String = "商品別売上数"
-
     Protected Overrides Function VerifyInner() As Boolean
         Dim workSheetIndex As Integer = WorkDocument.GetSheetIndex(TargetSheetName)
 
@@ -86,7 +84,7 @@ Public Class Verifier1_4_3
             Return False
         End If
 
-        If Not IsSameDataLables(workBarChart, answerBarChart) Then
+        If Not IsSameDataLabels(workBarChart, answerBarChart) Then
             Return False
         End If
 
@@ -108,7 +106,7 @@ Public Class Verifier1_4_3
         Return True
     End Function
 
-    Private Function IsSameDataLables(work As BarChart, answer As BarChart) As Boolean
+    Private Function IsSameDataLabels(work As BarChart, answer As BarChart) As Boolean
         Dim workDataLabels As DataLabels = work.Elements(Of DataLabels)().FirstOrDefault
         Dim answerDataLabels As DataLabels = answer.Elements(Of DataLabels)().FirstOrDefault
 
