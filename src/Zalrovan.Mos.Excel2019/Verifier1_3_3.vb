@@ -8,7 +8,9 @@ Imports Zalrovan.Mos.Mos2019.Core
 Public Class Verifier1_3_3
     Inherits AbstractSpreadsheetVerifier
     Private Const TargetSheetName = "2月売上記録"
+    Private Const TargetAddress = "C4:C38"
     Private Shared _expectedNumberFormats As Generic.List(Of String)
+    Private Shared _expectedNumberFormatsMistake As Generic.List(Of String)
     Private ReadOnly Property ExpectedNumberFormats As Generic.List(Of String)
         Get
             If _expectedNumberFormats Is Nothing Then
@@ -19,6 +21,15 @@ Public Class Verifier1_3_3
                 _expectedNumberFormats.Add("[$-409]h:mm\ AM/PM;@")
             End If
             Return _expectedNumberFormats
+        End Get
+    End Property
+    Private ReadOnly Property ExpectedNumberFormatsMistake As Generic.List(Of String)
+        Get
+            If _expectedNumberFormatsMistake Is Nothing Then
+                _expectedNumberFormatsMistake = New Generic.List(Of String)
+                _expectedNumberFormatsMistake.Add("G/標準")
+            End If
+            Return _expectedNumberFormatsMistake
         End Get
     End Property
 

@@ -8,6 +8,8 @@ Public Class Verifier1_4_3
 
     Private Const TargetSheetName As String = "売上数集計"
 
+    Private Const TargetChartTitle As String = "商品別売上数"
+
     Protected Overrides Function VerifyInner() As Boolean
         Dim workSheetIndex As Integer = WorkDocument.GetSheetIndex(TargetSheetName)
 

@@ -7,6 +7,12 @@ Public Class Verifier1_5_3
 
     Private Const TargetSheetName As String = "売上集計"
 
+    Private Shared ReadOnly TargetMistakeSheetNames As New List(Of String)({
+        "移動店舗売上集計",
+        "5月の売上",
+        "6月の売上"
+    })
+
     Protected Overrides Function VerifyInner() As Boolean
         Dim workSheetIndex = WorkDocument.GetSheetIndex(TargetSheetName)
         Dim answerSheetIndex = AnswerDocument.GetSheetIndex(TargetSheetName)

@@ -10,6 +10,7 @@ Public Class Verifier1_6_5
     Inherits AbstractSpreadsheetVerifier
 
     Private Const TargetSheetName As String = "利用分析"
+    Private Const GraphSheetName As String = "上位5位グラフ"
 
     Protected Overrides Function VerifyInner() As Boolean
 

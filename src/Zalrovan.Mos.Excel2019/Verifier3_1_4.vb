@@ -11,6 +11,9 @@ Public Class Verifier3_1_4
 #Region "定数定義"
     ''' <summary>処理対象のシート名</summary>
     Private Const TargetSheetName As String = "エリア別物件一覧"
+
+    Private Const TargetArea As String = "A4:I91"
+    Private Const TargetAreaForProfessinal As String = "A4:I88"
 #End Region
 
 #Region "内部処理"

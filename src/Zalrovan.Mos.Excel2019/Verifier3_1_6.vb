@@ -14,6 +14,8 @@ Public Class Verifier3_1_6
 
     ''' <summary>結合を判定するセル</summary>
     Private Const TargetMergeCell As String = "H23:I23"
+
+    Private Const RealWorkSheetindex As Integer = 0
 #End Region
 
 

@@ -28,6 +28,9 @@ Public Class Verifier5_4_4
     Private Const TagARun As String = "a:r"
     Private Const LayoutId As String = "layoutId"
 
+    Private Const NontargetGraph As String = "グラフ 1"
+    Private Const NonTargetGraphId As String = "2"
+
     Public Sub New()
     End Sub
 
